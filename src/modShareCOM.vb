@@ -53,7 +53,6 @@ Partial Module modShareCOM
     Public bgCOMwindowsShutdown As Boolean
     Private lmNetworkStatus As emCOM_NETWORK_STATUS
     Public bgNetworkFilesOK As Boolean
-    Private Const smBLOWFISHDEFAULTKEY As String = "BLOWFISH_DEFAULT_KEY_PLACEHOLDER"
     Private bmCustomPromptInitialized As Boolean
     Private bmCustomPromptsInUse As Boolean
     Private bmCustomPromptLogChanges As Boolean

@@ -25,9 +25,6 @@ Partial Public Class retCatapult20
   'm5iv local variables
 
   'm5iv fields supplied by ibmeft
-  Private Const lmIBM_EFT_POLL_SIG_CAP As Int32 = 50
-
-  Private Const lmOPOS_PINPAD_FORM_APPROVED As Short = 15 'frmPinPad expects this response with the correct PIN.
 
   Private Sub p_EmvSendPinBypassSetting()
     Dim sOption As String = ""

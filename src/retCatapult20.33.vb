@@ -45,11 +45,6 @@ Partial Public Class retCatapult20 ' 3RET20 - Hardware communication methods
     'App Type Constants
 #End Region
 
-#Region "TCP RECMON VARIABLES"
-
-    Public Property Enabled As Boolean
-#End Region
-
 #Region "TCP RECMON CONSTANTS"
 
     Private Const smTCP_STATE_CONNECTING As String = "connecting"

@@ -11,13 +11,6 @@ Imports CATEnumLib
 Partial Public Class retCatapult20
   Inherits CodeArchitects.VB6Library.VB6UserControl
 
-#Region "X Custom Declarations"
-
-'ibm pos for java objects (OPOS)
-
-Private Const OPOS_EPTR_JRN_EMPTY As Integer = 202
-
-#End Region
 
 #Region "X Event Handlers"
 

@@ -24,7 +24,7 @@ Partial Public Class retCatapult20
     Private smFiveSecondIbmEftMsgWaiting As String
     Private bmPosIsSignedOn As Boolean
     Private bmMonitorLicensed As Boolean
-    Private smCddProfs() As String
+    Private smCddProfs(3) As String
     Private smCddTimers As String
     Private smCustDispMsg As String
     Private bmCddYouSaved As Boolean
@@ -108,7 +108,7 @@ Partial Public Class retCatapult20
     Private lmMscomSleepFactor As Integer
     Private tmLPT() As P_LPT_T
     Private tmPAC As P_PAC_T
-    Private tmBarcode() As P_BARCODE_T
+    Private tmBarcode(2) As P_BARCODE_T
     Private Const lmHANDHELD_STATUS_INTERVAL As Short = 31
     Private tmHandheld As P_HANDHELD_T
     Private tmMagstripe() As P_MAGSTRIPE_T
@@ -120,7 +120,7 @@ Partial Public Class retCatapult20
     Private lmMicrComOpenTime As Integer
     Private bmMicrWin7Fix As Boolean
     Private tmEpsonESCPOS As P_EPSON_ESCPOS_T 'support for epson printers that require separte commands to change to close connections
-    Private tmCashDrawer() As P_CASH_DRAWER_T
+    Private tmCashDrawer(2) As P_CASH_DRAWER_T
 #End Region
     Private tmPinPad As P_PIN_PAD_T
     Private bmPinPadApp As Boolean
@@ -153,7 +153,7 @@ Partial Public Class retCatapult20
     'Windows Spooler flush string
     Private Const smRECPTR_WINDOWS_SPOOLER_FLUSH As String = "FlushToSpooler"
 #Region " Receipt printer structure"
-    Private tmRecPtr As P_RECPTR_T
+    Private tmRecPtr As New P_RECPTR_T(True)
 #End Region
 #Region " Scale protocol structures read scan "
     Private tmScale As P_SCALE_T
@@ -164,7 +164,7 @@ Partial Public Class retCatapult20
     Private tmSound As P_SOUND_T
 #End Region
 #Region "Signautre Capture"
-    Private tmSigCap() As P_SIGCAp_T
+    Private tmSigCap(2) As P_SIGCAp_T
 #End Region
 #Region " Queue structure and variables "
     ''' <summary>
@@ -512,7 +512,7 @@ Partial Public Class retCatapult20
     Private Const lmLDT_XMODEM_STATE_PREAMBLE_MAX As Short = 3
     Private Const lmLDT_XMODEM_STATE_REQUEST As Short = 4
     Private lmLDTxmodemState As Integer
-    Private smLDTxmodemPreamble() As String
+    Private smLDTxmodemPreamble(3) As String
     Private bmLDTxmodemMultiDownload As Boolean
     Private bmLDTxmodemUpload As Boolean
     Private bmLDTxmodemDownload As Boolean

@@ -694,7 +694,4 @@ Dim sCpnID As String
     End Class
 
 
-    Partial Public Class DoGetSignatureEventDispatcher : Inherits VB6EventDispatcherBase
-    End Class
-
 End Class
