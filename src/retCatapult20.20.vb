@@ -149,7 +149,7 @@ L1:
         Dim sShortName As String = ""
         ' The slot comes from the last character of the device name. A 2 selects slot 2, and
         ' anything else selects slot 1.
-        lIndex = VisualBasic6_Support.lib_3libbase_clsBaseCOM_DefInstance.lCOMclng(Right$(sDevice, 1))
+        lIndex = VisualBasic6_Support.lib_3libbase_clsBaseCOM_DefInstance.lCOMclng(Strings.Right(sDevice, 1))
         If lIndex <> 2 Then lIndex = 1
         ' Flags are cleared before the ShortName check, so an empty ShortName leaves the slot
         ' unconfigured with every type flag False.
@@ -273,7 +273,7 @@ L1:
                 tmSlvPtr.lIntType = 2
                 ' Only the last character is used, e.g. "LPT1" gives 1, so ports above 9
                 ' cannot be expressed.
-                tmSlvPtr.lPort = CInt(Right$(VisualBasic6_Support.lib_3libbase_clsRETINI_DefInstance.sRETINIgetVariable(sDevice, "z.lpt.port|s.lpt.port", True), 1))
+                tmSlvPtr.lPort = CInt(Strings.Right(VisualBasic6_Support.lib_3libbase_clsRETINI_DefInstance.sRETINIgetVariable(sDevice, "z.lpt.port|s.lpt.port", True), 1))
                 p_GetLptConfig(sDevice, tmSlvPtr.lPort)
 
 

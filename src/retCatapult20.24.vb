@@ -76,7 +76,7 @@ Partial Public Class retCatapult20
                             bmEmvCardInReader = True
                             If tmPinPad.bEmvExternalAid Then
                                 ' AID selection screen 
-                                Me.p_IbmEftSend("33.01.0000" & Chr$(28) & Chr$(28) & "C" & Chr$(28) & Chr$(28), False)
+                                Me.p_IbmEftSend("33.01.0000" & Chr(28) & Chr(28) & "C" & Chr(28) & Chr(28), False)
                             End If
 
                             'this gets changed by p_IbmEftOnlineRequest in 
@@ -201,7 +201,7 @@ Partial Public Class retCatapult20
                             ' fixed 33.12 reply.
                             If Mid$(sMessage & Space$(10), 8, 2) = "00" Then
                             Else
-                                p_IbmEftSend3312("33.12.0000" & Chr$(28) & "0" & Chr$(28))
+                                p_IbmEftSend3312("33.12.0000" & Chr(28) & "0" & Chr(28))
                             End If
                     End Select
                 End If
@@ -297,13 +297,13 @@ Partial Public Class retCatapult20
                 'message headers are separated with 0x1C, 
                 'function headers are separated with 0x1D.
                 oParse = New StringParse()
-                oParse.sSeparator = Chr$(28)
+                oParse.sSeparator = Chr(28)
                 oParse.sFullString = Mid$(sMessage, 6)
 
 
                 For lMsg = 1 To oParse.lCount
                     oFuncParse = New StringParse()
-                    oFuncParse.sSeparator = Chr$(29)
+                    oFuncParse.sSeparator = Chr(29)
                     oFuncParse.sFullString = oParse.sGetSegment(lMsg)
                     ' Function 14, subfunction 1 carries the parameter level in its third 0x1D
                     ' segment; a later match overwrites an earlier one.
@@ -318,7 +318,7 @@ Partial Public Class retCatapult20
 
             Case "63." 'p_IbmEftFindFileData
                 oParse = New StringParse()
-                oParse.sSeparator = Chr$(28)
+                oParse.sSeparator = Chr(28)
                 oParse.sFullString = Mid$(sMessage, 5)
 
 
@@ -331,11 +331,11 @@ Partial Public Class retCatapult20
                         Case "/HOST/EMVCLESS.XML"
                             ' A first segment starting with 0 means the file was found, and the
                             ' rest of that segment is its length; -1 marks a missing file. Any
-                            ' Chr$(3) is stripped from the CRC.
+                            ' Chr(3) is stripped from the CRC.
                             If Strings.Left(oParse.sGetSegment(1), 1) = 0 Then
                                 lmIbmEftLenEmvClessFile = CInt(Mid$(oParse.sGetSegment(1), 2))
                                 smIbmEftCrcEmvClessFile = oParse.sGetSegment(2)
-                                Call VisualBasic6_Support.lib_3libbase_clsBaseCOM_DefInstance.COMstringGSub(Chr$(3), "", smIbmEftCrcEmvClessFile)
+                                Call VisualBasic6_Support.lib_3libbase_clsBaseCOM_DefInstance.COMstringGSub(Chr(3), "", smIbmEftCrcEmvClessFile)
                             Else
                                 lmIbmEftLenEmvClessFile = -1 'File not found
                             End If
@@ -343,7 +343,7 @@ Partial Public Class retCatapult20
                             If Strings.Left(oParse.sGetSegment(1), 1) = 0 Then
                                 lmIbmEftLenEmvContactFile = CInt(Mid$(oParse.sGetSegment(1), 2))
                                 smIbmEftCrcEmvContactFile = oParse.sGetSegment(2)
-                                Call VisualBasic6_Support.lib_3libbase_clsBaseCOM_DefInstance.COMstringGSub(Chr$(3), "", smIbmEftCrcEmvContactFile)
+                                Call VisualBasic6_Support.lib_3libbase_clsBaseCOM_DefInstance.COMstringGSub(Chr(3), "", smIbmEftCrcEmvContactFile)
                             Else
                                 lmIbmEftLenEmvContactFile = -1 'File not found
                             End If
@@ -366,7 +366,7 @@ Partial Public Class retCatapult20
                 smIbmEftDeviceId = ""
 
                 oParse = New StringParse()
-                oParse.sSeparator = Chr$(28)
+                oParse.sSeparator = Chr(28)
                 oParse.sFullString = sMessage
                 ' Four layouts are recognised: more than eleven 0x1C segments, exactly eleven,
                 ' fixed width over 68 characters, and fixed width of exactly 63. Any other length
@@ -502,7 +502,7 @@ Partial Public Class retCatapult20
                         ' is echoed in a 04 message and the bin request repeated with the stored
                         ' counter and account number.
                         If Mid$(sMessage, 5, 1) = "0" Then
-                            If Mid$(sMessage, 6, 1) = Chr$(27) Then
+                            If Mid$(sMessage, 6, 1) = Chr(27) Then
                                 PinPadReset()
                                 If bmSteeredOnce Then bmResetReceived = True
 
@@ -596,9 +596,9 @@ Partial Public Class retCatapult20
             Case "29."
                 If "29.20000400" = Mid$(sMessage, 2, 11) Then
                     'KEEP THIS: Format is : 29.200004004ppppPANxx/yy
-                    lCNT = InStr(sMessage, Chr$(3))
-                    ' A Chr$(3) past position 13 is required; the expiration is the text before
-                    ' it, e.g. with Chr$(3) at 18 it is characters 13 to 17.
+                    lCNT = InStr(sMessage, Chr(3))
+                    ' A Chr(3) past position 13 is required; the expiration is the text before
+                    ' it, e.g. with Chr(3) at 18 it is characters 13 to 17.
                     If lCNT > 13 Then
                         sExpirationDate = Trim$(Mid$(sMessage & Space$(13), 13, lCNT - 13))
                         smMagstripeExpirationDate = sExpirationDate
@@ -611,9 +611,9 @@ Partial Public Class retCatapult20
                 ElseIf "29.20000395" = Mid$(sMessage, 2, 11) Then
                     'Test for either plain text pan or an encrypted pan from a P2PE device
                     bmIbmEftIfPanEnctypted = False
-                    lCNT = InStr(sMessage, Chr$(3))
+                    lCNT = InStr(sMessage, Chr(3))
                     If lCNT > 13 Then
-                        ' A value before Chr$(3) that reads as non-zero marks the PAN encrypted,
+                        ' A value before Chr(3) that reads as non-zero marks the PAN encrypted,
                         ' which asks for the 90.1 block instead of raising the swipe.
                         bmIbmEftIfPanEnctypted = (VisualBasic6_Support.lib_3libbase_clsBaseCOM_DefInstance.lCOMclng(Mid$(sMessage & Space$(13), 13, lCNT - 13)) <> 0)
                     End If
@@ -624,7 +624,7 @@ Partial Public Class retCatapult20
                         Call p_RaiseMagstripeReceived()
                     End If
                 ElseIf "29.20000414" = Mid$(sMessage, 2, 11) Then
-                    lCNT = InStr(sMessage, Chr$(3))
+                    lCNT = InStr(sMessage, Chr(3))
                     If lCNT > 13 Then
                         bmIbmEftIfPanEnctypted = (VisualBasic6_Support.lib_3libbase_clsBaseCOM_DefInstance.lCOMclng(Mid$(sMessage & Space$(13), 13, lCNT - 13)) <> 0)
                     End If

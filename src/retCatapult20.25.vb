@@ -311,7 +311,7 @@ Partial Public Class retCatapult20
                 bSpinForCompleteMessage = False
 
                 'If received STX (May be valid message)
-                If Asc(Left$(smIbmEftReceiveBuf, 1)) = STX Then
+                If Asc(Strings.Left(smIbmEftReceiveBuf, 1)) = STX Then
                     'Does message containg ETX
                     lpos = InStr(smIbmEftReceiveBuf, Chr6(ETX))
                     'If a partial EFT Message has been received & there is more stuff after the ETX
@@ -362,7 +362,7 @@ Partial Public Class retCatapult20
                             smIbmEftReceiveBuf = Mid$(smIbmEftReceiveBuf, lpos)
                         End If
                     End If
-                ElseIf Asc(Left$(smIbmEftReceiveBuf, 1)) = ACK Then
+                ElseIf Asc(Strings.Left(smIbmEftReceiveBuf, 1)) = ACK Then
                     smIbmEftReceiveBuf = Mid$(smIbmEftReceiveBuf, 2)
                     If bmIbmEftSent Then
                         If Mid$(smIbmEftTransmitBlock, 2, 3) = "62." Then
@@ -411,7 +411,7 @@ Partial Public Class retCatapult20
                             p_IbmEftDownloadParameter()
                         End If
                     End If
-                ElseIf Asc(Left$(smIbmEftReceiveBuf, 1)) = NAK Then
+                ElseIf Asc(Strings.Left(smIbmEftReceiveBuf, 1)) = NAK Then
                     smIbmEftReceiveBuf = Mid$(smIbmEftReceiveBuf, 2)
                     If bmIbmEftSent Then
                         p_LogMsg("p_IbmEftReceive", "Received a NAK for message: " & p_sIbmEftFormatForLog(smIbmEftTransmitBlock))
@@ -438,7 +438,7 @@ Partial Public Class retCatapult20
                     bSpinForCompleteMessage = Len6(smIbmEftReceiveBuf) > 0
                 Else
                     'Unkown character tossit out
-                    p_LogMsg("p_IbmEftReceive", "Received non-protocol character: " & p_sIbmEftFormatForLog(Left$(smIbmEftReceiveBuf, 1)))
+                    p_LogMsg("p_IbmEftReceive", "Received non-protocol character: " & p_sIbmEftFormatForLog(Strings.Left(smIbmEftReceiveBuf, 1)))
                     ' The loop flag is not set here, so characters after the discarded one are
                     ' examined only when more data arrives.
                     smIbmEftReceiveBuf = Mid$(smIbmEftReceiveBuf, 2)
@@ -467,7 +467,7 @@ Partial Public Class retCatapult20
 
         ' Padding to 10 characters lets short data be compared without Left$ returning fewer
         ' characters.
-        bPriorityMessage = Left$(sData & Space(10), 10) = "33.07.0000"
+        bPriorityMessage = Strings.Left(sData & Space(10), 10) = "33.07.0000"
         sData = Chr6(STX) & sData & Chr6(ETX)
         ' The LRC covers STX, data and ETX, and is appended after the ETX, the same layout
         ' p_IbmEftReceive checks.

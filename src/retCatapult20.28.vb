@@ -67,7 +67,7 @@ Partial Public Class retCatapult20
 
                             Case 4
                                 System.Diagnostics.Debug.WriteLine("sBuffer = """ & sBuffer & """")
-                                sChar = Left(sBuffer, 1)
+                                sChar = Strings.Left(sBuffer, 1)
                                 ' The state stays at 4 after a D or M request, so the next line is
                                 ' read as another command.
                                 If sChar = "D" Or sChar = "M" Then
@@ -244,7 +244,7 @@ Partial Public Class retCatapult20
                          tmMagstripe(lMagstripeIdx).sRxMagstripe)
                 ' A swipe is complete only when the buffer for this reader ends in CR LF. Partial
                 ' data builds up across calls.
-                If Right(tmMagstripe(lMagstripeIdx).sRxMagstripe, 2) = vbCrLf Then
+                If Strings.Right(tmMagstripe(lMagstripeIdx).sRxMagstripe, 2) = vbCrLf Then
                     '
                     ' We got the entire magstripe and need to process it.  We will use
                     ' the smMagstripe variable to pass the data to
@@ -308,7 +308,7 @@ Partial Public Class retCatapult20
                         smTrack1Data = ""
                         lCount = oStrParse.lCount
                         For lDx = 1 To lCount
-                            sDesc = Left(oStrParse.sGetSegment(lDx), 1)
+                            sDesc = Strings.Left(oStrParse.sGetSegment(lDx), 1)
                             Select Case sDesc
                                 Case "%"
                                     smMagstripe = oStrParse.sGetSegment(lDx)
@@ -355,7 +355,7 @@ Partial Public Class retCatapult20
                 .sData = .sData & sData
                 p_LogMsg("3ret20.p_ReceiveMicr", _
                          "MICR sData = " & sData & "  *** smRxMICR = " & .sData)
-                If Right(.sData, 2) = vbCrLf Then
+                If Strings.Right(.sData, 2) = vbCrLf Then
                     '
                     ' We got the entire MICR line and need to process it.
                     '
@@ -367,12 +367,12 @@ Partial Public Class retCatapult20
                     lStatusIdx = InStr(.sData, "/")
                     If lStatusIdx > 0 Then
                         .sStatus = Trim(Mid(.sData & "   ", lStatusIdx + 1, 2))
-                        .sData = Left(.sData, lStatusIdx - 1)
+                        .sData = Strings.Left(.sData, lStatusIdx - 1)
                     End If
                     ' The CR LF is removed here only when there was no "/". The two leading spaces
                     ' let Right work on data shorter than 2 characters.
-                    If Right("  " & .sData, 2) = vbCrLf Then _
-                       .sData = Left(.sData, Len(.sData) - 2)
+                    If Strings.Right("  " & .sData, 2) = vbCrLf Then _
+                       .sData = Strings.Left(.sData, Len(.sData) - 2)
                     ' Every "U" becomes "O" and every "-" becomes "D" before the data is raised.
                     lib_3libbase_clsBaseCOM_DefInstance.COMstringGSub("U", "O", .sData)
                     lib_3libbase_clsBaseCOM_DefInstance.COMstringGSub("-", "D", .sData)
@@ -437,7 +437,7 @@ Partial Public Class retCatapult20
                             lDx = InStr(sData, vbNullChar)
                             If lDx > 0 Then
                                 If lDx > 1 Then _
-                                    tmMicr.sData = tmMicr.sData & Left(sData, lDx - 1)
+                                    tmMicr.sData = tmMicr.sData & Strings.Left(sData, lDx - 1)
                                 sData = Mid(sData, lDx + 1)
                                 tmEpsonESCPOS.bReceivingMicrData = False
                                 bMicrArmed = False
@@ -457,7 +457,7 @@ Partial Public Class retCatapult20
                             ' the other 2 are parsed again.
                             lDx = 4 - Len(tmEpsonESCPOS.sStatus)
                             If Len(sData) >= lDx Then
-                                tmEpsonESCPOS.sStatus = tmEpsonESCPOS.sStatus & Left(sData, lDx)
+                                tmEpsonESCPOS.sStatus = tmEpsonESCPOS.sStatus & Strings.Left(sData, lDx)
                                 If Len(sData) > lDx Then
                                     sData = Mid(sData, lDx + 1)
                                 Else
@@ -485,7 +485,7 @@ Partial Public Class retCatapult20
                             lDx = 4 - Len(tmEpsonESCPOS.sInkStatus)
                             If Len(sData) >= lDx Then
                                 tmEpsonESCPOS.sInkStatus = _
-                                tmEpsonESCPOS.sInkStatus & Left(sData, lDx)
+                                tmEpsonESCPOS.sInkStatus & Strings.Left(sData, lDx)
                                 If Len(sData) > lDx Then
                                     sData = Mid(sData, lDx + 1)
                                 Else
@@ -502,23 +502,23 @@ Partial Public Class retCatapult20
                             '
                             ' Start looking for something we might recognize
                             '
-                            If Left(sData, 1) = Chr(&H37) Or _
-                               Left(sData, 1) = Chr(&H5F) Then
+                            If Strings.Left(sData, 1) = Chr(&H37) Or _
+                               Strings.Left(sData, 1) = Chr(&H5F) Then
                                 tmEpsonESCPOS.bReceivingMicrData = True
-                                tmMicr.sData = Left(sData, 1)
+                                tmMicr.sData = Strings.Left(sData, 1)
 
-                            ElseIf (Asc(Left(sData, 1)) And &H91) = &H10 Then
+                            ElseIf (Asc(Strings.Left(sData, 1)) And &H91) = &H10 Then
                                 tmEpsonESCPOS.bReceivingStatus = True
-                                tmEpsonESCPOS.sStatus = Left(sData, 1)
+                                tmEpsonESCPOS.sStatus = Strings.Left(sData, 1)
                                 If Len(sData) > 1 Then
                                     sData = Mid(sData, 2)
                                 Else
                                     sData = ""
                                 End If
 
-                            ElseIf Left(sData, 1) = Chr(&H35) Then
+                            ElseIf Strings.Left(sData, 1) = Chr(&H35) Then
                                 tmEpsonESCPOS.bReceivingInkStatus = True
-                                tmEpsonESCPOS.sInkStatus = Left(sData, 1)
+                                tmEpsonESCPOS.sInkStatus = Strings.Left(sData, 1)
                                 If Len(sData) > 1 Then
                                     sData = Mid(sData, 2)
                                 Else
@@ -745,7 +745,7 @@ Partial Public Class retCatapult20
             ' Start by stripping out nonsense characters
             '
             Do While Len(sStarBuffer) > 0
-                lStatus = Asc(Left(sStarBuffer, 1))
+                lStatus = Asc(Strings.Left(sStarBuffer, 1))
                 ' Only an odd byte can start a Star status. An even byte, or an odd byte with no
                 ' known length, is dropped one at a time until a valid start byte leads the
                 ' buffer.
@@ -828,11 +828,11 @@ Partial Public Class retCatapult20
                         End If
 
                     Else
-                        sStarBuffer = Right(sStarBuffer, Len(sStarBuffer) - 1)
+                        sStarBuffer = Strings.Right(sStarBuffer, Len(sStarBuffer) - 1)
                     End If
 
                 Else
-                    sStarBuffer = Right(sStarBuffer, Len(sStarBuffer) - 1)
+                    sStarBuffer = Strings.Right(sStarBuffer, Len(sStarBuffer) - 1)
                 End If
 
             Loop

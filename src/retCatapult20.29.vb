@@ -162,7 +162,7 @@ Partial Public Class retCatapult20
                 oStr.sFullString = tmScale.sReceiveBuffer
                 ' This exact reply means the scale rejected the last command.
                 If tmScale.sReceiveBuffer = vbLf & "?" & vbCr & Chr(3) Then
-                    RaiseEvent MagstripeError("ScaleError", "Scale reports unrecognized command.", False)
+                    RaiseEvent ScaleError("Scale reports unrecognized command.", False)
                     Exit Sub
                 End If
 
@@ -234,7 +234,7 @@ Partial Public Class retCatapult20
                         'the cashier press Decrement while Zero button on scale.
                         'This is for CardKey scale only.
                         If tmScale.sLastMessage <> tmScale.sZeroCmd Then
-                            RaiseEvent MagstripeError("ScaleError", "Scale in motion.", False)
+                            RaiseEvent ScaleError("Scale in motion.", False)
                             bScaleError = True
                         End If
                     End If
@@ -244,18 +244,18 @@ Partial Public Class retCatapult20
                         'the cashier press Decrement while Zero button on scale.
                         'This is for CardKey scale only.
                         If tmScale.sLastMessage <> tmScale.sZeroCmd Then
-                            RaiseEvent MagstripeError("ScaleError", "Scale at zero.", False)
+                            RaiseEvent ScaleError("Scale at zero.", False)
                             bScaleError = True
                         End If
                     End If
 
                     If (iStatusB3 And &H1) = &H1 Then
-                        RaiseEvent MagstripeError("ScaleError", "Scale under capacity.", False)
+                        RaiseEvent ScaleError("Scale under capacity.", False)
                         bScaleError = True
                     End If
 
                     If (iStatusB3 And &H2) = &H2 Then
-                        RaiseEvent MagstripeError("ScaleError", "Scale over capacity.", False)
+                        RaiseEvent ScaleError("Scale over capacity.", False)
                         bScaleError = True
                     End If
 

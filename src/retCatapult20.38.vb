@@ -614,7 +614,7 @@ Err_:
                         frmCDD.WriteCustDisp(sData, "", False)
                     Else
                         'UPGRADE_WARNING: Couldn't resolve default property of object frmCustDisp.lblLine().Caption.
-                        CType(frmCustDisp.lblLine(Item:=1), CodeArchitects.VB6Library.VB6Label).Caption = Left(sData, 20) & "     "
+                        CType(frmCustDisp.lblLine(Item:=1), CodeArchitects.VB6Library.VB6Label).Caption = Strings.Left(sData, 20) & "     "
                         'UPGRADE_WARNING: Couldn't resolve default property of object frmCustDisp.lblLine().Caption.
                         CType(frmCustDisp.lblLine(Item:=2), CodeArchitects.VB6Library.VB6Label).Caption = Mid(sData, 21, 20) & "      "
                     End If
@@ -699,7 +699,7 @@ Err_:
                         frmCDD.WriteCustDisp(sData, sSubTotal, bSkipDupCheck)
                     Else
                         'UPGRADE_WARNING: Couldn't resolve default property of object frmCustDisp.lblLine().Caption.
-                        CType(frmCustDisp.lblLine(Item:=1), CodeArchitects.VB6Library.VB6Label).Caption = Left(sData, 20) & "     "
+                        CType(frmCustDisp.lblLine(Item:=1), CodeArchitects.VB6Library.VB6Label).Caption = Strings.Left(sData, 20) & "     "
                         'UPGRADE_WARNING: Couldn't resolve default property of object frmCustDisp.lblLine().Caption.
                         CType(frmCustDisp.lblLine(Item:=2), CodeArchitects.VB6Library.VB6Label).Caption = Mid(sData, 21, 20) & "      "
                     End If

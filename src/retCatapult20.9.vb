@@ -39,7 +39,7 @@ Partial Public Class retCatapult20
             ' 41, 81, 121), and their length comes from lCustDispLen.
             sSigDisclaimer = sSigDisclaimer & Space(160)
             'Capture first 40 characters for first line
-            tmPinPad.sSigDisclaimer = Left(sSigDisclaimer, tmPinPad.lCustDispLen)
+            tmPinPad.sSigDisclaimer = Strings.Left(sSigDisclaimer, tmPinPad.lCustDispLen)
             'Capture second 40 characters for second line
             tmPinPad.sSigDisclaimer = tmPinPad.sSigDisclaimer & Mid(sSigDisclaimer, 41, tmPinPad.lCustDispLen)
             'Capture third 40 characters for third line
@@ -182,7 +182,7 @@ Partial Public Class retCatapult20
                             End If
                         End If
                     Next
-                    sNewMsg &= Right(sData, 1)
+                    sNewMsg &= Strings.Right(sData, 1)
                 Else
                     sNewMsg = sData
                 End If
@@ -233,7 +233,7 @@ Partial Public Class retCatapult20
             If Not tmPinPad.bConsumerDisplay Then Exit Sub
 
             If Len6(sLine2) Then
-                s160 = Left(sLine1 & Space(20), 20) & sLine2
+                s160 = Strings.Left(sLine1 & Space(20), 20) & sLine2
             Else
                 s160 = sLine1
             End If
@@ -287,7 +287,7 @@ Partial Public Class retCatapult20
                         sAbbrMsg = p_sSquishPinPadCustDispMsg(s160)
                         If tmPinPad.lCustDispLen >= 40 Or Len6(sAbbrMsg) < tmPinPad.lCustDispLen Then
                             If Mid(s160, 21, 6) = "Change" Or Mid(s160, 21, 4) = "Tax " Then
-                                PinPadWriteCustDisp(Left(s160, 20))
+                                PinPadWriteCustDisp(Strings.Left(s160, 20))
                                 PinPadWriteCustDisp(Mid(s160, 21, 6) & " " & Mid(s160, 27))
                             Else
                                 PinPadWriteCustDisp(s160)
@@ -296,7 +296,7 @@ Partial Public Class retCatapult20
                             sLine1 = Trim(sLine1)
                             sLine2 = " " & Trim(sLine2)
                             If (Len6(sLine1) + Len6(sLine2)) > tmPinPad.lCustDispLen Then
-                                sLine1 = Left(sLine1, tmPinPad.lCustDispLen - Len6(sLine2))
+                                sLine1 = Strings.Left(sLine1, tmPinPad.lCustDispLen - Len6(sLine2))
                                 PinPadWriteCustDisp(sLine1 & sLine2)
                             Else
                                 sLine1 = Trim(sLine1)

@@ -38,6 +38,11 @@ Partial Class retCatapult20
       VisualBasic6_Support.EnsureVB6LibraryInitialization()
    End Sub
 
+   <System.Diagnostics.DebuggerNonUserCode()> Public Sub New()
+      MyBase.New()
+      InitializeComponents()
+   End Sub
+
    'NOTE: The following procedure is required by the Windows Form Designer
    'It can be modified using the Windows Form Designer.  
    'Do not modify it using the code editor.

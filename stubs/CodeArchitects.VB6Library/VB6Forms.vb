@@ -445,7 +445,6 @@ Public Class VB6UserControl
     Implements IVB6Component
 
     Private m_ObjectIsInitializing As Boolean
-    Private m_InitializeComponentsRan As Boolean
     Private m_Initialized As Boolean
     Private m_Sited As Boolean
     Private m_Terminated As Boolean
@@ -484,11 +483,7 @@ Public Class VB6UserControl
         Set(ByVal value As Boolean)
             Dim wasOn As Boolean = m_ObjectIsInitializing
             m_ObjectIsInitializing = value
-            If value Then
-                m_InitializeComponentsRan = True
-            ElseIf wasOn Then
-                EnsureInitialized()
-            End If
+            If wasOn AndAlso Not value Then EnsureInitialized()
         End Set
     End Property
 
@@ -567,62 +562,11 @@ Public Class VB6UserControl
         End Set
     End Property
 
-    ''' <summary>
-    ''' VB6 Left$(string, length). Inside a migrated user control the bare name Left meant the
-    ''' string function (Control.Left would capture it); the position stays Control.Left.
-    ''' </summary>
-    Protected Shadows Function Left(ByVal str As Object, ByVal length As Integer) As String
-        Return Strings.Left(If(str Is Nothing, "", CStr(str)), length)
-    End Function
-
-    ''' <summary>VB6 Right$(string, length), for the same reason as Left.</summary>
-    Protected Shadows Function Right(ByVal str As Object, ByVal length As Integer) As String
-        Return Strings.Right(If(str Is Nothing, "", CStr(str)), length)
-    End Function
-
     ''' <summary>Runs the VB6 Initialize event once, after the control is built.</summary>
     Private Sub EnsureInitialized()
         If m_Initialized OrElse Not m_BaseReady OrElse m_ObjectIsInitializing Then Return
         m_Initialized = True
-        If Not m_InitializeComponentsRan Then BuildControlArrays()
         UserControl_Initialize_VB6()
-    End Sub
-
-    ''' <summary>
-    ''' Builds each Nothing field of type VB6ControlArray(Of T) from the fields named
-    ''' &lt;FieldName&gt;_NNN of type T, as the designer's InitializeComponents does.
-    ''' </summary>
-    Private Sub BuildControlArrays()
-        Const flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.DeclaredOnly
-        Dim t As Type = Me.GetType()
-        Do While t IsNot Nothing AndAlso t IsNot GetType(VB6UserControl)
-            For Each f As Reflection.FieldInfo In t.GetFields(flags)
-                If Not f.FieldType.IsGenericType OrElse f.FieldType.GetGenericTypeDefinition() IsNot GetType(VB6ControlArray(Of )) Then Continue For
-                If f.GetValue(Me) IsNot Nothing Then Continue For
-                Dim itemType As Type = f.FieldType.GetGenericArguments()(0)
-                Dim items As New ArrayList
-                For Each g As Reflection.FieldInfo In t.GetFields(flags)
-                    If g.Name.StartsWith(f.Name & "_", StringComparison.OrdinalIgnoreCase) AndAlso itemType.IsAssignableFrom(g.FieldType) Then
-                        Dim v As Object = g.GetValue(Me)
-                        If v IsNot Nothing Then items.Add(v)
-                    End If
-                Next
-                ' VB WithEvents fields are stored as properties backed by "_Name" fields.
-                For Each p As Reflection.PropertyInfo In t.GetProperties(flags)
-                    If p.Name.StartsWith(f.Name & "_", StringComparison.OrdinalIgnoreCase) AndAlso itemType.IsAssignableFrom(p.PropertyType) AndAlso p.GetIndexParameters().Length = 0 Then
-                        Dim v As Object = p.GetValue(Me, Nothing)
-                        If v IsNot Nothing AndAlso Not items.Contains(v) Then items.Add(v)
-                    End If
-                Next
-                f.SetValue(Me, Activator.CreateInstance(f.FieldType, items.ToArray(itemType)))
-            Next
-            t = t.BaseType
-        Loop
-    End Sub
-
-    Protected Overrides Sub OnLayout(ByVal e As LayoutEventArgs)
-        If m_BaseReady AndAlso Not m_Initialized Then EnsureInitialized()
-        MyBase.OnLayout(e)
     End Sub
 
     Protected Overrides Sub OnCreateControl()
