@@ -14,6 +14,7 @@ Module modOwnConst
     Public Const ESC As Integer = 27
     Public Const FS As Integer = 28
     Public Const FS_ASC As Integer = 28
+    Public Const FS_ As Integer = 28
     Public Const sgCR As String = vbCr
 
     ' Bitmap header compression: uncompressed.
@@ -52,4 +53,11 @@ Module modOwnConst
     Public Const emRETRY As Integer = 4
     Public Const egIDCANCEL As Integer = 2
     Public Const egIDYES As Integer = 6
+
+    ''' <summary>The kernel32 calls (HID reports are written through it).</summary>
+    Public ReadOnly Property API As lib_3enum10.clsNativeMethodsKernel32
+        Get
+            Return VisualBasic6_Support.lib_3enum10_clsNativeMethodsKernel32_DefInstance
+        End Get
+    End Property
 End Module

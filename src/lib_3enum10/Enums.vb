@@ -56,6 +56,11 @@ Namespace Global.lib_3enum10
         egCOM_COLOR_TOOLBAR = 4
     End Enum
 
+    ''' <summary>Window style of a started program (clsBaseEXEC.COMexecApp).</summary>
+    Public Enum egEXEC_WINDOW_STYLE As Integer
+        EXEC_NORMALOP = 1
+    End Enum
+
     Public Enum egCOM_SCREEN_SIZE As Integer
         egSCREEN_SIZE_NONE = 0
         eg_OTHER = 0

@@ -19,17 +19,24 @@ Public NotInheritable Class Ui
         Return c
     End Function
 
+    ' The work runs in the UI thread's own context, not the caller's (the forms' default instances live there).
     Public Shared Function Run(Of T)(ByVal f As Func(Of T)) As T
-        Return CType(marshal.Invoke(f), T)
+        Using ExecutionContext.SuppressFlow()
+            Return CType(marshal.Invoke(f), T)
+        End Using
     End Function
 
     Public Shared Sub Run(ByVal a As Action)
-        marshal.Invoke(a)
+        Using ExecutionContext.SuppressFlow()
+            marshal.Invoke(a)
+        End Using
     End Sub
 
     ' Queues work without waiting for it: for calls that open a modal window.
     Public Shared Sub Post(ByVal a As Action)
-        marshal.BeginInvoke(a)
+        Using ExecutionContext.SuppressFlow()
+            marshal.BeginInvoke(a)
+        End Using
     End Sub
 
     ' Waits until the condition, checked on the UI thread, holds; False when it did not within the time.
