@@ -49,7 +49,9 @@ Public Declare Sub CopyMemory Lib "kernel32" Alias "RtlMoveMemory" (ByRef Destin
 ''' The Integer result turns negative after 2^31 ms, about 24.8 days of uptime, and the underlying
 ''' count wraps after about 49.7 days.
 ''' </summary>
-Public Declare Function GetTickCount Lib "kernel32" () As Integer
+Public Function GetTickCount() As Integer
+    Return Environment.TickCount
+End Function
 
 ''' <summary>
 ''' Returns 0 on failure.
