@@ -11,6 +11,11 @@ Partial Friend Class frmCustDisp
         VisualBasic6_Support.EnsureVB6LibraryInitialization()
     End Sub
 
+    Public Sub New()
+        MyBase.New()
+        InitializeComponents()
+    End Sub
+
     <System.Diagnostics.DebuggerNonUserCode()> _
     Protected Overrides Sub InitializeComponents()
         Me.ObjectIsInitializing = True

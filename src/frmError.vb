@@ -307,11 +307,12 @@ Exception:
         End If
 
     End Sub
-    Private Sub Form_Activate()
+    Private Sub Form_Activate() Handles MyBase.Activated
 
     End Sub
-    Private Sub Form_KeyPress(ByRef KeyAscii As Short)
+    Private Sub Form_KeyPress(ByVal eventSender As Object, ByVal eventArgs As KeyPressEventArgs) Handles MyBase.KeyPress
 
+        Dim KeyAscii As Short = AscW(eventArgs.KeyChar)
         Dim sNotes As String
 
         sNotes = ""

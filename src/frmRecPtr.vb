@@ -43,11 +43,11 @@ Friend Class frmRecPtr
     Private Sub cmdSaveMe_Click() Handles cmdSaveMe.Click
         modShareCOM.COMformSizeSave(Me, smMY_NAME)
     End Sub
-    Private Sub Form_Load()
+    Private Sub Form_Load() Handles MyBase.Load
         If Not bmInitialized Then p_Init()
     End Sub
 
-    Private Sub Form_Resize()
+    Private Sub Form_Resize() Handles MyBase.Resize
         With Me
             ' Below the minimum size the form is grown back instead of laid out.
             If .Width > cmdClear.Width And .Height > txtOutput.Top + 2 * cmdClear.Height Then

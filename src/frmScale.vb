@@ -94,7 +94,7 @@ Partial Friend Class frmScale
         If bmArmed Then
             ' myCtl is late-bound, so the target must have ReceiveScaleVirtual2 or this call fails
             ' at run time.
-            myCtl.ReceiveScaleVirtual2(a_string, txtUOM, txtGrossNet, optInMotion.Value)
+            myCtl.ReceiveScaleVirtual2(a_string, txtUOM.Text, txtGrossNet.Text, optInMotion.Value)
         End If
     End Sub
 
@@ -103,7 +103,7 @@ Partial Friend Class frmScale
         COMformSizeSave(Me, smMY_NAME)
     End Sub
 
-    Private Sub Form_Load()
+    Private Sub Form_Load() Handles MyBase.Load
         If Not bmInitialized Then
             p_Init()
         End If

@@ -80,6 +80,12 @@ L1:
             'Extract the data element number
             sData = Mid(sData, 2, Len(sData) - 3)
             Select Case sData
+                Case "29.10000402"
+                    'Account name: the name field of track 1
+                    If lmCardIdx < 1 Or lmCardIdx > lmCardDefCnt Then
+                        Exit Sub
+                    End If
+                    myCtl.DataFromPinpad("29.20000402" & Split(omCardDefs(lmCardIdx).sTrack1 & "^^", "^")(1))
                 Case "29.10000406"
                     'Track 1 data
                     If lmCardIdx < 1 Or lmCardIdx > lmCardDefCnt Then
@@ -290,7 +296,7 @@ L1:
         Dim sXactType As String = ""
         Dim sEMV As String = ""
 
-        If lmCardIdx < 0 Then
+        If lmCardIdx < 1 Then
         ElseIf lmCardIdx > lmCardDefCnt Then
             Exit Sub
         Else
@@ -373,7 +379,7 @@ L1:
     Private Sub lstCard_SelChange(ByRef ItemIndex As Integer) Handles lstCard.SelChange
         ' List rows are 0-based and omCardDefs is 1-based, so row 0 maps to omCardDefs(1).
         lmCardIdx = ItemIndex + 1 'not base 0, and don't need the extra line
-        cmdAuth.Enabled = lmCardIdx > 0 And lmCardIdx < lmCardDefCnt
+        cmdAuth.Enabled = lmCardIdx > 0 And lmCardIdx <= lmCardDefCnt
     End Sub
 
     Private Sub lstTransType_GotFocus() Handles lstTransType.GotFocus

@@ -390,6 +390,7 @@ EXIT_PROC:
 
 	Private Sub cmdCashDrawer_Click() Handles cmdCashDrawer.Click
 		bmCashDrawerOpened = False
+		DirectCast(myCtl, retCatapult20).VirtualCashDrawerClosed()
 		p_UpdateStatus()
 	End Sub
 #End Region

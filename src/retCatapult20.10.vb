@@ -192,13 +192,12 @@ Partial Public Class retCatapult20
 	                If tmCashDrawer(2).lIntType = 4 Then
 	                    p_OposOpenCashDrawer(2)
 	                End If
-	                ' A cash drawer whose type equals lmOPOS_PINPAD_FORM_APPROVED is set up over
-	                ' TCP/IP rather than through OPOS.
-	                If tmCashDrawer(1).lIntType = lmOPOS_PINPAD_FORM_APPROVED Then
+	                ' TCP/IP cash drawers get their buzzer setting.
+	                If tmCashDrawer(1).lIntType = lmINT_TCPIP Then
 	                    p_TcpipCashDrawerInit(1)
 	                End If
 
-	                If tmCashDrawer(2).lIntType = lmOPOS_PINPAD_FORM_APPROVED Then
+	                If tmCashDrawer(2).lIntType = lmINT_TCPIP Then
 	                    p_TcpipCashDrawerInit(2)
 	                End If
 

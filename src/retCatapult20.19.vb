@@ -288,7 +288,7 @@ Partial Public Class retCatapult20
         ' connection is not treated as open after the printer is reconfigured.
         bmTcpRecMon = lib_3libbase_clsBaseINI_DefInstance.bINIsysGetPreference("TcpRecMon", False)
         smTcpRecMonHost = lib_3libbase_clsBaseINI_DefInstance.sINIsysGetPreference("TcpRecMonHost", "")
-        lmTcpRecMonPort = lib_3libbase_clsBaseINI_DefInstance.lINIsysGetPreference("TcpRecMonPort", 0)
+        lmTcpRecMonPort = lib_3libbase_clsBaseINI_DefInstance.lINIsysGetPreference("TcpRecMonPort", 9000)
         'Set flag as closed
         bmTcpRecMonOpen = False
         bmW40Enabled = True

@@ -188,7 +188,7 @@ Done:
                 '
                 bmIbmEftDownloadingParameterFile = True
                 '
-                frmPinPadDownload.MeShow("Updating PinPad displays and logos", True, lmIbmEftDownloadBlockCount)
+                frmPinPadDownload.MeShow("Updating PinPad displays and logos", False, lmIbmEftDownloadBlockCount)
                 '
             End If
             '
@@ -257,7 +257,7 @@ Done:
                 omIbmEftFileLineReader = New lib_3libbase.FileLineReader
                 omIbmEftFileLineReader.FileOpen(smIbmEftProgramFileName)
                 '
-                frmPinPadDownload.MeShow("Updating PinPad programs", False, lmIbmEftDownloadBlockCount)
+                frmPinPadDownload.MeShow("Updating PinPad programs", True, lmIbmEftDownloadBlockCount)
                 '
                 bmIbmEftDownloadingProgramFile = True
                 '

@@ -70,9 +70,9 @@ Partial Public Class retCatapult20 ' 3RET20 - Hardware communication methods
         Static lConnectStart As Integer
         Try
             p_bTcpCashDrawerConnect = False
-            ' Only drawers of interface type lmOPOS_PINPAD_FORM_APPROVED are reached over TCP.
-            ' Every other type returns False without connecting.
-            If tmCashDrawer(lDrawerNumber).lIntType <> lmOPOS_PINPAD_FORM_APPROVED Then
+            ' Only TCP/IP drawers are reached over TCP. Every other type returns False without
+            ' connecting.
+            If tmCashDrawer(lDrawerNumber).lIntType <> lmINT_TCPIP Then
             Else
                 Call p_LogMsg("p_bTcpCashDrawerConnect", "Connecting to cash drawer #" & lDrawerNumber)
                 ' Pending events are pumped before the socket is reused, so earlier events are
@@ -145,7 +145,7 @@ Partial Public Class retCatapult20 ' 3RET20 - Hardware communication methods
     '           p_OpenCashDrawer
     Private Sub p_TcpCashDrawerDisconnect(ByRef lDrawerNumber As Integer)
         Try
-            If tmCashDrawer(lDrawerNumber).lIntType <> lmOPOS_PINPAD_FORM_APPROVED Then
+            If tmCashDrawer(lDrawerNumber).lIntType <> lmINT_TCPIP Then
             Else
                 Call p_LogMsg("p_TcpCashDrawerDisconnect", "Disconnecting drawer #" & lDrawerNumber)
                 ' A drawer whose connect timed out was already closed there, so Close is not
@@ -182,7 +182,7 @@ Partial Public Class retCatapult20 ' 3RET20 - Hardware communication methods
         Try
             ' A message is sent only when the drawer is idle. A drawer that is disconnected or
             ' still sending silently drops it.
-            If tmCashDrawer(lDrawerNumber).lIntType <> lmOPOS_PINPAD_FORM_APPROVED Then
+            If tmCashDrawer(lDrawerNumber).lIntType <> lmINT_TCPIP Then
             ElseIf tmCashDrawer(lDrawerNumber).sTcpState <> smTCP_STATE_IDLE Then
             Else
                 Call p_LogMsg("p_TcpCashDrawersend", "Sending tp drawer #" & lDrawerNumber & ": " & sMsg)
@@ -266,9 +266,7 @@ Partial Public Class retCatapult20 ' 3RET20 - Hardware communication methods
                         ' smTcpRecMonHost must be a literal IP address. A host name makes Parse
                         ' throw, and the second Catch turns that into the disconnected state.
                         Dim oIpAddress As IPAddress = System.Net.IPAddress.Parse(smTcpRecMonHost)
-                        ' This path always connects to port 9000. lmTcpRecMonPort is used only by
-                        ' the TCP control path below.
-                        Dim remoteEP As New IPEndPoint(oIpAddress, 9000)
+                        Dim remoteEP As New IPEndPoint(oIpAddress, lmTcpRecMonPort)
                         omSocket = New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
 
                         omSocket.BeginConnect(remoteEP, New AsyncCallback(AddressOf p_TcpRecMonConnectCallBack), omSocket)

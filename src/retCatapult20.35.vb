@@ -645,16 +645,16 @@ ERROR_W40PrintSignature:
         sFramedData = sData & vbCrLf
 
         ' The route depends on the slave printer's interface type. Type 3 goes out through the PAC
-        ' data port, while types 1 and 2 share the receipt printer's port.
+        ' data port, types 1 and 2 through the slave printer's own port.
         Select Case tmSlvPtr.lIntType
             Case 3
                 p_QueueAdd(3, tmPAC.lDataPort, 4, 5, sFramedData)
 
             Case 1
-                p_QueueAdd(1, tmRecPtr.lPort, 4, 0, sFramedData)
+                p_QueueAdd(1, tmSlvPtr.lPort, 4, 0, sFramedData)
 
             Case 2
-                p_QueueAdd(2, tmRecPtr.lPort, 4, 0, sFramedData)
+                p_QueueAdd(2, tmSlvPtr.lPort, 4, 0, sFramedData)
 
             Case Else
                 Debug.WriteLine("W40Print: " & tmRecPtr.lIntType & ": Interface type not supported.")
@@ -686,7 +686,12 @@ ERROR_W80Print:
 
         sFramedData = sData & vbCrLf
 
-        p_RecPtrQueue(sData)
+        Select Case tmSlvPtr.lIntType
+            Case 3
+                p_QueueAdd(3, tmPAC.lDataPort, 4, 5, sData)
+            Case 1, 2
+                p_QueueAdd(tmSlvPtr.lIntType, tmSlvPtr.lPort, 4, 0, sData)
+        End Select
 
         Exit Sub
 

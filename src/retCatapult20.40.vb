@@ -60,7 +60,7 @@ Partial Public Class retCatapult20
         p_LogMsg("TCP_OnException", "Code = " & CStr(nErrorCode) & ": " & sErrorDesc)
     End Sub
 
-    Private Sub TCP_OnSend(ByVal nDataTag As Integer)
+    Private Sub TCP_OnSend(ByVal nDataTag As Integer) Handles TCP.OnSend
         smTcpRecMonState = smTCP_STATE_IDLE
     End Sub
 
@@ -86,7 +86,7 @@ Partial Public Class retCatapult20
 
     End Sub
 
-    Private Sub TcpCash1_OnSend(ByVal nDataTag As Integer)
+    Private Sub TcpCash1_OnSend(ByVal nDataTag As Integer) Handles TcpCash1.OnSend
         tmCashDrawer(1).sTcpState = smTCP_STATE_IDLE
         p_LogMsg("TcpCash1_OnSend", "Sent!")
     End Sub
@@ -111,7 +111,7 @@ Partial Public Class retCatapult20
 
     End Sub
 
-    Private Sub TcpCash2_OnSend(ByVal nDataTag As Integer)
+    Private Sub TcpCash2_OnSend(ByVal nDataTag As Integer) Handles TcpCash2.OnSend
         tmCashDrawer(2).sTcpState = smTCP_STATE_IDLE
         p_LogMsg("TcpCash2_OnSend", "Sent!")
     End Sub

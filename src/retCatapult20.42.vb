@@ -374,7 +374,8 @@ Partial Public Class retCatapult20
             Select Case tmCashDrawer(lDrawerNumber).lIntType
                 Case lmINT_MULTIPLE_MONITOR
                     frmVirtual.OpenCashDrawer()
-                Case lmOPOS_PINPAD_FORM_APPROVED
+                    tmCashDrawer(lDrawerNumber).lStatus = lmCASH_DRAWER_OPEN_STATUS_OPEN
+                Case lmINT_TCPIP
                     p_OpenCashDrawerTcpip(lDrawerNumber)
                 Case lmINT_OPOS
                     CObj(OPOSCashDrawer(lDrawerNumber)).OpenDrawer()
@@ -399,6 +400,14 @@ Partial Public Class retCatapult20
         Catch ex As Exception
             frmError.Warning("retCatapult20.p_OpenCashDrawer", Err.Number, "Oops!")
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' The Close button of frmVirtual's cash drawer panel: the on-screen drawers are shut.
+    ''' </summary>
+    Friend Sub VirtualCashDrawerClosed()
+        If tmCashDrawer(1).lIntType = lmINT_MULTIPLE_MONITOR Then tmCashDrawer(1).lStatus = lmCASH_DRAWER_OPEN_STATUS_CLOSED
+        If tmCashDrawer(2).lIntType = lmINT_MULTIPLE_MONITOR Then tmCashDrawer(2).lStatus = lmCASH_DRAWER_OPEN_STATUS_CLOSED
     End Sub
 
     ''' <summary>

@@ -465,9 +465,9 @@ Partial Public Class retCatapult20
             ' Leaves before the assignment below, but the result is still 0, the Integer default.
             If tmPinPad.lIntType = RETAIL_DEVICE.EPPSERVER Then Exit Function
             p_lGetIbmEftQueueCount = 0
-            ' The real queue count is used once the version check is done or the file system level
-            ' is above 1. Until then the version-check count is reported.
-            If bmIbmEftVersionCheckComplete Or lmIbmEftFileSystemLevel > 1 Then
+            ' The real queue count is used once the version check is done. Until then the
+            ' version-check count is reported.
+            If bmIbmEftVersionCheckComplete Then
                 p_lGetIbmEftQueueCount = lmIbmEftQueueCount
                 Exit Function
             End If

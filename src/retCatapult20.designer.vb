@@ -55,6 +55,9 @@ Partial Class retCatapult20
         MSComm = New CodeArchitects.VB6Library.VB6ControlArray(Of CodeArchitects.VB6Library.VB6MSComm)(New CodeArchitects.VB6Library.VB6MSComm() {MSComm_001})
         Comm = New CodeArchitects.VB6Library.VB6ControlArray(Of ocxw_pdqcom32.VB6PDQComm)(New ocxw_pdqcom32.VB6PDQComm() {Comm_001})
         OPOSCashDrawer = New CodeArchitects.VB6Library.VB6ControlArray(Of ocxw_oposcashdrawer.VB6OPOSCashDrawer)(New ocxw_oposcashdrawer.VB6OPOSCashDrawer() {OPOSCashDrawer_002, OPOSCashDrawer_001})
+        AddHandler MSComm.ItemEvent, Sub(i, n, a) If n = "OnComm" Then MsComm_OnComm(i)
+        AddHandler Comm.ItemEvent, Sub(i, n, a) If n = "OnComm" Then Comm_OnComm(i)
+        AddHandler OPOSCashDrawer.ItemEvent, Sub(i, n, a) If n = "StatusUpdateEvent" Then OPOSCashDrawer_StatusUpdateEvent(i, a(0))
 
         ObjectIsInitializing = False
     End Sub

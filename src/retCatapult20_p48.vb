@@ -150,7 +150,7 @@ Partial Public Class retCatapult20
     bmPinPadApp = PropBag.ReadProperty("PinPadApp", False)
   End Sub
 
-  Private Sub UserControl_Show()
+  Private Sub UserControl_Show() Handles MyBase.Load
     HeightTwips = 495
     WidthTwips = 495
   End Sub

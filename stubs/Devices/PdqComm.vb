@@ -432,7 +432,7 @@ Namespace ocxw_pdqcom32
                 If m_Input.Length = 0 Then Return
             End SyncLock
             m_CommEvent = comEvReceive
-            FireOnComm()
+            RaiseEvent OnComm()
         End Sub
 
         Private Sub ReceiveDownload(ByVal buf() As Byte, ByVal n As Integer)
@@ -490,25 +490,8 @@ Namespace ocxw_pdqcom32
                      m_XferStatus = status
                      m_XferMessage = message
                      m_CommEvent = comEvTransfer
-                     FireOnComm()
+                     RaiseEvent OnComm()
                  End Sub)
-        End Sub
-
-        ''' <summary>Raises OnComm. When nothing handles the event (a VB6 control array element whose
-        ''' array does not wire it), calls the owner's &lt;array&gt;_OnComm(Index) as VB6 did, the index
-        ''' being the _NNN suffix of the element's name.</summary>
-        Private Sub FireOnComm()
-            If OnCommEvent IsNot Nothing Then
-                RaiseEvent OnComm()
-                Return
-            End If
-            Dim owner As Control = Parent
-            Dim cut As Integer = If(Name, "").LastIndexOf("_"c)
-            Dim index As Short
-            If owner Is Nothing OrElse cut <= 0 OrElse Not Short.TryParse(Name.Substring(cut + 1), index) Then Return
-            Dim handler As Reflection.MethodInfo = owner.GetType().GetMethod(Name.Substring(0, cut) & "_OnComm",
-                Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.IgnoreCase)
-            If handler IsNot Nothing Then handler.Invoke(owner, New Object() {index})
         End Sub
 
         Protected Overrides Sub Dispose(ByVal disposing As Boolean)
