@@ -247,6 +247,9 @@ L1:
                     Exit Sub
                 Case "09."
                     Exit Sub
+                Case "11."
+                    'Status request: idle, nothing pending
+                    myCtl.DataFromPinpad("11.00")
                 Case "13."
                     'Totals that match the results we are giving the user
                     Dim oFrom As New lib_3libbase.StringParse
