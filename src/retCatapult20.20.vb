@@ -48,6 +48,7 @@ Partial Public Class retCatapult20
             bmPacCashTwo = False
             bmPacCustDisp = False
             bmPacPinPad = False
+            ReDim tmMagstripe(1) ' p_GetMagstripeConfig fills slot 1 only while it is empty
             W80port = 2 ' The default slave port.
 
             ' This one should alter the Barcode entries
