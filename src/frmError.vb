@@ -348,7 +348,7 @@ Exception:
                         p_TechnicalDetailsMsgBox()
                         bmBusy = False
 
-                    Case 59, 66, 98
+                    Case 57, 66, 98
                         bmBusy = True
                         p_CopyToClipboard()
                         bmBusy = False

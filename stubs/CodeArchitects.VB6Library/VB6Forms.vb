@@ -236,6 +236,13 @@ Public Class VB6Form
         Return True
     End Function
 
+    ''' <summary>Mono's ShowDialog disables every open form, this one too when VB6 Load opened it
+    ''' before Show vbModal: a modal form enables itself again when it comes up.</summary>
+    Protected Overrides Sub OnShown(ByVal e As EventArgs)
+        If Modal AndAlso Not Enabled Then Enabled = True
+        MyBase.OnShown(e)
+    End Sub
+
     Protected Overrides Sub OnFormClosing(ByVal e As FormClosingEventArgs)
         If Not m_Unloading Then
             Dim cancel As Short = 0

@@ -29,9 +29,15 @@ Namespace Global.lib_3enum10
             End Try
         End Function
 
-        ''' <summary>Plays the system sound that matches the message box type.</summary>
+        ''' <summary>Plays the system sound that matches the message box type. Elsewhere than on Windows the
+        ''' terminal bell rings instead: Mono's system sounds keep a thread-pool thread blocked for good
+        ''' when no audio device answers.</summary>
         Public Shared Function MessageBeep(ByVal uType As Integer) As Integer
             Try
+                If Environment.OSVersion.Platform <> PlatformID.Win32NT Then
+                    Console.Beep()
+                    Return 1
+                End If
                 Select Case uType
                     Case MessageBeepTypes.Hand : Media.SystemSounds.Hand.Play()
                     Case MessageBeepTypes.Question : Media.SystemSounds.Question.Play()
