@@ -247,21 +247,20 @@ Public Class PinPadTests
         Directory.CreateDirectory(drivers)
         File.WriteAllLines(Path.Combine(drivers, "prog.dat"), {"P1", "P2"})
         File.WriteAllLines(Path.Combine(drivers, "parm.dat"), {"61.A", "61.B", "61.C"})
-        Dim label = Function() Application.OpenForms.Cast(Of Form)().First(Function(x) x.GetType().Name = "frmPinPadDownload").Controls.Find("lblProgressMsg", True)(0).Text
-        Dim title = Function() Application.OpenForms.Cast(Of Form)().First(Function(x) x.GetType().Name = "frmPinPadDownload").Controls.Find("lblTitle", True)(0).Text
+        ' The download window as the pad's request leaves it: {title, progress message}, or Nothing when closed.
+        Dim request = Function(block As String) Ui.Run(Function()
+                                                           f.Catapult.DataFromPinpad(block)
+                                                           Dim w = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) x.GetType().Name = "frmPinPadDownload")
+                                                           If w Is Nothing Then Return Nothing
+                                                           Return {w.Controls.Find("lblTitle", True)(0).Text, w.Controls.Find("lblProgressMsg", True)(0).Text}
+                                                       End Function)
         Try
             Arm(f)
-            FromPad(f, "02.")
-            Assert.True(Ui.WaitFor(Function() IsOpen("frmPinPadDownload")), "no program download window")
-            Assert.Equal({"Updating PinPad programs", "Downloading program block 1 of 2"}, Ui.Run(Function() {title(), label()}))
-            FromPad(f, "02.")
-            Assert.True(Ui.WaitFor(Function() Not IsOpen("frmPinPadDownload")), "the program window stays open")
+            Assert.Equal({"Updating PinPad programs", "Downloading program block 1 of 2"}, request("02."))
+            Assert.Null(request("02."))
 
-            FromPad(f, "59.000000001")
-            Assert.True(Ui.WaitFor(Function() IsOpen("frmPinPadDownload")), "no parameter download window")
-            Assert.Equal({"Updating PinPad displays and logos", "Downloading parameter block 1 of 3"}, Ui.Run(Function() {title(), label()}))
-            FromPad(f, "59.000000001")
-            Assert.True(Ui.WaitFor(Function() label() = "Downloading parameter block 2 of 3"))
+            Assert.Equal({"Updating PinPad displays and logos", "Downloading parameter block 1 of 3"}, request("59.000000001"))
+            Assert.Equal({"Updating PinPad displays and logos", "Downloading parameter block 2 of 3"}, request("59.000000001"))
         Finally
             Host.Stop(f)
         End Try
