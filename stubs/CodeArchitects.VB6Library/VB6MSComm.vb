@@ -1,8 +1,7 @@
 ' Stand-in for the VB6 migration support library CodeArchitects.VB6Library (not available here).
 ' VB6MSComm: the MSComm serial port control on System.IO.Ports.SerialPort. CommPort n is COMn on
-' Windows and /dev/ttyS(n-1) elsewhere (the environment variable VB6_COMMPORT<n> may name another
-' device, e.g. a pseudo terminal). Errors are the MSComm ones: 8002 invalid port number, 8005 port
-' already open, 8018 port not open, 380 invalid setting.
+' Windows and /dev/ttyS(n-1) elsewhere. Errors are the MSComm ones: 8002 invalid port number, 8005
+' port already open, 8018 port not open, 380 invalid setting.
 Option Strict Off
 Option Explicit On
 
@@ -205,8 +204,6 @@ Public Class VB6MSComm
     End Property
 
     Private Function DeviceName() As String
-        Dim alias6 As String = Environment.GetEnvironmentVariable("VB6_COMMPORT" & m_CommPort)
-        If Not String.IsNullOrEmpty(alias6) Then Return alias6
         If IO.Path.DirectorySeparatorChar = "\"c Then Return "COM" & m_CommPort
         Return "/dev/ttyS" & (m_CommPort - 1)
     End Function

@@ -1,7 +1,6 @@
 ' Stand-in for the VB6PDQComm serial control (PDQComm, an MSComm-compatible serial port control with
 ' file transfer) that retCatapult20 creates from the wrapper assembly ocxw_pdqcom32 (ActiveX driver).
-' It talks through System.IO.Ports. COM port n is the device named by the environment variable COMn
-' (for example COM3=/dev/pts/4); without it, COMn on Windows and /dev/ttyS(n-1) elsewhere.
+' It talks through System.IO.Ports. COM port n is COMn on Windows and /dev/ttyS(n-1) elsewhere.
 ' Opening fails the way the control did: error 8002 for a port that does not exist, 8005 for a port
 ' already open. Received bytes raise OnComm with CommEvent 2 on the UI thread.
 Option Strict Off
@@ -274,8 +273,6 @@ Namespace ocxw_pdqcom32
 
         ''' <summary>The device behind COM port n.</summary>
         Private Shared Function DeviceOf(ByVal n As Integer) As String
-            Dim mapped As String = Environment.GetEnvironmentVariable("COM" & n)
-            If Not String.IsNullOrEmpty(mapped) Then Return mapped
             If Environment.OSVersion.Platform = PlatformID.Win32NT Then Return "COM" & n
             Return "/dev/ttyS" & (n - 1)
         End Function
