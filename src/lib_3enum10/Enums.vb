@@ -67,8 +67,10 @@ Namespace Global.lib_3enum10
         lgCOM_SCREEN_SIZE_640x480_FULL = 1
         lgCOM_SCREEN_SIZE_640x480_HALF = 2
         lgCOM_SCREEN_SIZE_640x480_POPUP = 3
-        egSCRN_SIZE_SM = 3
-        SCREEN_SIZE_SMALL = 3
+        ' The small and largest sizes hold the designed client areas of the forms that ask for them on a
+        ' 1280x1024 screen: frmVirtPP 591x435, frmRecPtr 298x608, frmVirtual placed at the left edge.
+        egSCRN_SIZE_SM = 1
+        SCREEN_SIZE_SMALL = 7
         lgCOM_SCREEN_SIZE_800x600_FULL = 4
         egMED_SCREEN = 4
         lgCOM_SCREEN_SIZE_800x600_HALF = 5
@@ -79,7 +81,7 @@ Namespace Global.lib_3enum10
         lgCOM_SCREEN_SIZE_1366x768_FULL = 10
         lgCOM_SCREEN_SIZE_1440x900_FULL = 11
         lgCOM_SCREEN_SIZE_1920x1080_FULL = 12
-        frmSCREEN_LARGEST = 12
+        frmSCREEN_LARGEST = 9
     End Enum
 
     ''' <summary>Resource ids of the custom prompt captions.</summary>
