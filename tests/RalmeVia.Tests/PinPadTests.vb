@@ -57,10 +57,14 @@ Public Class PinPadTests
         Return Ui.Run(Function() OnPad(name).Text)
     End Function
 
+    ' Arms the pad and waits until the card prompts (70.), which the pad's online reply queues last, have been sent:
+    ' while a queued message is still waiting, the pad's ACK of it would move a download the test starts on by a block.
     Private Shared Sub Arm(ByVal f As HostForm)
         Assert.True(Ui.WaitFor(Function() f.Catapult.bPinPadEnabled AndAlso Sent().Any(Function(s) s.StartsWith("60.114"))), "the session did not start")
+        Dim prompts = Sent().Where(Function(s) s.StartsWith("70.")).Count()
         Assert.Equal("ok", Host.Call_(f, "bPinPadArmed True"))
         Assert.True(Ui.WaitFor(Function() OnPad("lblStatus").Text = "Online"), "the pad did not go online")
+        Assert.True(Ui.WaitFor(Function() Sent().Where(Function(s) s.StartsWith("70.")).Count() > prompts), "the card prompts were not sent")
     End Sub
 
     Private Shared Sub FromPad(ByVal f As HostForm, ByVal block As String)
