@@ -354,6 +354,7 @@ EXIT_PROC:
 			lblMicrStatus.Caption = "The MICR is disarmed."
 			cmdMicr.Enabled = False
 		End If
+		lblMicrColor.Width = lblMicrStatus.Width
 		'
 		If bmCashDrawerOpened Then
 			lblCashDrawerstatus.Caption = "OPEN"
