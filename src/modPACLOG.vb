@@ -54,6 +54,7 @@ PACLOGclose_Error:
             If ((clsBaseDATE.lDATEpartMonth(lFileDate) <> clsBaseDATE.lDATEpartMonth(clsBaseDATE.qDATEnow())) Or (clsBaseDATE.lDATEpartYear(lFileDate) <> clsBaseDATE.lDATEpartYear(clsBaseDATE.qDATEnow()))) Then
                 If Not (clsBaseFILE.bCOMfileDelete(smPacLogFile, True)) Then
                     frmError.Warning("MACRO.p_sGetLogFileName", 1, "Can't delete log file (" & smPacLogFile & ")")
+                    bmPacLogging = False
                     Exit Sub
                 End If
             Else
@@ -105,6 +106,7 @@ PACLOGopen_Error:
 PACLOGwriteLine_Error: 
 		
 		frmError.Warning("modPACLOG.PACLOGwriteLine", Err.Number, "Oops!")
+		If [iF] <> 0 Then FileClose6([iF])
 	End Sub
 	
 	''' <summary>
