@@ -116,7 +116,7 @@ Public Declare Function WNetCancelConnection2 Lib "mpr.dll" Alias "WNetCancelCon
 ''' </summary>
 Public Declare Function WNetGetUser Lib "mpr.dll" Alias "WNetGetUserA" (ByVal lpName As String, ByVal lpUsername As String, ByRef lpnLength As Integer) As Integer
 'Used By Net Functions To Return Actual Net Error
-Public Declare Function WNetGetLastError Lib "mpr.dll" Alias "WNetGetLastErrorA" (ByRef lpError As Short, ByVal lpErrorBuf As String, ByVal nErrorBufSize As Short, ByVal lpNameBuf As String, ByVal nNameBufSize As Short) As Short
+Public Declare Function WNetGetLastError Lib "mpr.dll" Alias "WNetGetLastErrorA" (ByRef lpError As Integer, ByVal lpErrorBuf As String, ByVal nErrorBufSize As Short, ByVal lpNameBuf As String, ByVal nNameBufSize As Short) As Short
 
 '----------------------------------------------------------------------
 ' Process API Implementation  Used for PROCESSES enumeration
