@@ -25,7 +25,7 @@ Module modShareCDD
     ''' </summary>
     Private Const smLAYOUT_FS2I As String = "Square (4:3) Monitor w/2 Image Areas|1024|768|2|0|0|520|520|Courier New|15.36|520|0|520|200|MS Sans Serif|17.92|710|0|1028|48|MS Sans Serif|25.|1|30|3|0|520|504|378|378|520|504|342"
     Private Const smLAYOUT_WS1I As String = "Widescreen (8:5) Monitor w/1 Image Area|1440|900|1|0|0|469|666|Courier New|14.4|666|0|469|180|MS Sans Serif|16.8|846|0|1440|54|MS Sans Serif|24|1|30|3|0|469|931|846|282|981|0|0"
-    Private Const smLAYOUT_FS1I As String = "Square (4:3) Monitor w/1 Image Area|1024|768|2|0|0|520|520|Courier New|15.36|520|0|520|200|MS Sans Serif|17.92|710|0|1028|48|MS Sans Serif|25.|1|30|3|0|520|504|710|222|335|0|0"
+    Private Const smLAYOUT_FS1I As String = "Square (4:3) Monitor w/1 Image Area|1024|768|1|0|0|520|520|Courier New|15.36|520|0|520|200|MS Sans Serif|17.92|710|0|1028|48|MS Sans Serif|25.|1|30|3|0|520|504|710|222|335|0|0"
     Private Const smLAYOUT_xS1I As String = "Widescreen (16:9) Monitor w/1 Image Area|1920|1080|1|0|0|563|818|Courier New|16|818|0|563|216|MS Sans Serif|20|1024|0|1920|64|MS Sans Serif|28|1|30|3|0|564|1355|1024|282|981|0|0"
     ''' <summary>
     ''' Indexes 0 to 4; slot 0 is never filled, and the presets sit at 1 to 4 by the constants
@@ -91,9 +91,9 @@ Module modShareCDD
 
         bgCDDisLocated = False
         If lgCDDtop < 0 Then bgCDDisLocated = True
-        If lgCDDtop >= Screen6.Height Then bgCDDisLocated = True
+        If lgCDDtop >= Screen6.Height \ Screen6.TwipsPerPixelY Then bgCDDisLocated = True
         If lgCDDleft < 0 Then bgCDDisLocated = True
-        If lgCDDleft >= Screen6.Width Then bgCDDisLocated = True
+        If lgCDDleft >= Screen6.Width \ Screen6.TwipsPerPixelX Then bgCDDisLocated = True
         ' An off-screen window with no saved layout falls back to the 4:3 two-image preset.
         If bgCDDisLocated And lgCDDlayout = 0 Then lgCDDlayout = lgCDD_LAYOUT_FS2I_IDX
 
