@@ -217,8 +217,11 @@ Partial Module modShareCOM
             bTempInModel = bgInModalDialog
 
             bgInModalDialog = True
-            frm.Show(1, Nothing)
-            bgInModalDialog = bTempInModel
+            Try
+                frm.Show(1, owner)
+            Finally
+                bgInModalDialog = bTempInModel
+            End Try
 
             If formParent IsNot Nothing Then
                 ' Focus goes back only if closing frm did not already reactivate the parent, and
