@@ -181,7 +181,7 @@ Partial Module modShareCOM
             If lSubStringLen > 0 Then
                 lIndex = InStr(sString, sSubString, hlCompare)
                 If lIndex Then
-                    lOccurance = 1
+                    lOccurance = 0
                     Do While lIndex
                         lOccurance = lOccurance + 1
                         ' The search resumes after the end of each match, so overlapping matches
