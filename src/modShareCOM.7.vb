@@ -288,6 +288,7 @@ Partial Module modShareCOM
                                 Else
                                     sText = "Network Master directory, '" & sDirectory & "' not available. No User interface available (OCX/DLL)."
                                     COMlogApp(sText, False)
+                                    lmNetworkStatus = emCOM_NETWORK_STATUS.lmCOM_NETWORK_CLIENT_DOWN
                                     ' Without a UI there is no retry. The loop ends and
                                     ' bgNetworkFilesOK stays False.
                                     Exit Do
@@ -306,6 +307,7 @@ Partial Module modShareCOM
                                 Else
                                     sText = "File '" & sFileName & "' missing from Network Master directory.  Network file access skipped. No User interface available (OCX/DLL)"
                                     COMlogApp(sText, False)
+                                    lmNetworkStatus = emCOM_NETWORK_STATUS.lmCOM_NETWORK_CLIENT_DOWN
                                 End If
                                 ' A missing file is not retried, with or without a UI.
                                 Exit Do
