@@ -359,9 +359,11 @@ p_LogMessageContinuesError:
                             bTryAgain = False
                         Else
                             sError = "Could not close the log file"
+                            FileClose6(iFileNbr)
                         End If
                     Else
                         sError = "Could not write to the log file"
+                        FileClose6(iFileNbr)
                     End If
                 Else
                     sError = "Could not open the log file"
