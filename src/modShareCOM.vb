@@ -132,7 +132,7 @@ Partial Module modShareCOM
     Public Function CSng6(ByVal value As String) As Single
         Return VB6Methods.CSng6(TrimSpaceAfterSign(value))
     End Function
-    Private ReadOnly reTrimSpaceAfterSign As New System.Text.RegularExpressions.Regex("(?<sign>\+|-)(?<space>\s*)(?<char>.+)", System.Text.RegularExpressions.RegexOptions.Compiled)
+    Private ReadOnly reTrimSpaceAfterSign As New System.Text.RegularExpressions.Regex("^\s*(?<sign>\+|-)(?<space>\s*)(?<char>.+)", System.Text.RegularExpressions.RegexOptions.Compiled)
     ''' <summary>
     ''' Drops whitespace between a leading + or - and the text after it, so "- 12.5" becomes "-12.5"
     ''' and "+  7" becomes "+7". Null or empty input returns String.Empty. Input with no sign is
