@@ -52,7 +52,7 @@ Partial Public Class retCatapult20
 	                bmIbmEftOfflineSent = False
 
 	                ' Set before any port is opened. Any exception later in this sequence lands in
-	                ' the Catch, which sets it back to False.
+	                ' the Catch, which leaves it True so a later disable can close what was opened.
 	                bmEnabled = True
 	                e = UBound6(tmCOM)
 	                For o = 1 To e
@@ -213,6 +213,9 @@ Partial Public Class retCatapult20
 	                If bmMagstripeArmed Then
 	                    bMagstripeArmed = False
 	                End If
+	                If bmMicrArmed Then
+	                    bMicrArmed = False
+	                End If
 	                ' Pending PAC commands and the current selection are dropped only when a PAC
 	                ' command port is configured.
 	                If tmPAC.lCmdPort > 0 Then
@@ -297,7 +300,7 @@ Partial Public Class retCatapult20
 	            End If
 
 	        Catch ex
-	            bmEnabled = False
+	            If bNewValue = False Then bmEnabled = False
 	            iError = Err.Number
 	            sResp = Err.Description
 	            ' These two port errors get text an operator can act on. All other errors keep

@@ -40,7 +40,7 @@ Public Class EnableErrorTests
             Assert.Equal("3ret20", err(0))
             Assert.Equal(76, CInt(err(1)))
             Assert.Contains("/nonexistent/LPT1", CStr(err(2)))
-            Assert.Equal("= False", Host.Call_(f, "Enabled"))
+            Assert.Equal("= True", Host.Call_(f, "Enabled"))
             Assert.Null(Ui.OpenForm("frmVirtual"))
             Assert.Equal("ok", Host.Call_(f, "bBarcodeArmed True"))
             Assert.Equal("= False", Host.Call_(f, "bBarcodeArmed"))

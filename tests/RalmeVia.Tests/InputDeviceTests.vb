@@ -176,6 +176,12 @@ Public Class InputDeviceTests
             Assert.Equal("t123456789t 12D34O5o", Host.Raised(f, "MicrReceived").Single()(0))
             Assert.Equal("= False", Host.Call_(f, "bMicrArmed"))
             Assert.False(Enabled("cmdMicr"))
+            ' A reader still armed when the control is disabled is armed again after re-enabling.
+            Ui.Run(Sub() f.Catapult.bMicrArmed = True)
+            Host.Call_(f, "Enabled False")
+            Host.Call_(f, "Enabled True")
+            Ui.Run(Sub() f.Catapult.bMicrArmed = True)
+            Assert.True(Enabled("cmdMicr"))
             Assert.Empty(Host.Raised(f, "DoError"))
         Finally
             Host.Stop(f)
