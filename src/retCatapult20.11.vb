@@ -448,7 +448,8 @@ Partial Public Class retCatapult20
             ' The separator must be at position 10 or later, so at least 9 characters have to
             ' come before it.
             iLoc = InStr(sBinString, "D")
-            If iLoc < 10 Then iLoc = InStr(sBinString, "d") Else If iLoc < 10 Then iLoc = InStr(sBinString, "T") 'On average, the 'D' or 'd' will occur when 19 bytes (38 digits) of the string have been read...
+            If iLoc < 10 Then iLoc = InStr(sBinString, "d")
+            If iLoc < 10 Then iLoc = InStr(sBinString, "T") 'On average, the 'D' or 'd' will occur when 19 bytes (38 digits) of the string have been read...
             If iLoc < 10 Then Exit Function
 
             sBinString = Strings.Left(sBinString, iLoc - 1)        'remove 'd' and the expiration date and service code
