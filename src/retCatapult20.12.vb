@@ -114,6 +114,7 @@ End Sub
 '               relative to the previous coordinate, negative results are
 '               forced to 0 and Y is flipped against the largest Y found.
 '*******************************************************************************
+Dim bFirstPoint As Boolean = True
 Dim iX As Integer
 Dim iY As Integer
 Dim iNdx As Integer
@@ -144,6 +145,7 @@ Dim iHiByte As Integer
         iSigStartByteY = CInt(((iTemp1) And &H3) * 512)
         iLastX = 0
         iLastY = 0
+        bFirstPoint = True
       ElseIf iTemp1 = 112 Then
         ' Line-end marker. The flip loops skip any 4-byte entry whose Y bytes are both FF.
         smOposSignature = smOposSignature & Chr6(&HFF) & Chr6(&HFF) & Chr6(&HFF) & Chr6(&HFF)
@@ -165,12 +167,12 @@ Dim iHiByte As Integer
         iX = iX + (iTemp1 And &H38) / 8
         iY = iY + (iTemp1 And &H7)
 
-        ' Only the first point after a start byte is absolute and gets the start-byte base. A
-        ' point that was clamped to X 0 also makes the next point absolute.
-        If iLastX = 0 Then
+        ' Only the first point after a start byte is absolute and gets the start-byte base.
+        If bFirstPoint Then
           'Justify the coordinates
           iX = iX + iSigStartByteX
           iY = iY + iSigStartByteY
+          bFirstPoint = False
         Else
           If (iX And &H100) = &H100 Then
             ' A set 0x100 bit marks a negative 9-bit move. Xor with 0x1FF plus 1 gives its size:
