@@ -73,6 +73,7 @@ Partial Public Class retCatapult20
             End If
             bmBusy = False
         Catch ex As Exception
+            bmBusy = False
             frmError.Warning("retCatapult20.p_FiveSecondLogging", Err.Number, "Oops!")
         End Try
     End Sub
@@ -135,7 +136,7 @@ Partial Public Class retCatapult20
             Case VisualBasic6_Support.lib_3enum10_clsRETINIconst_DefInstance.sgRETINI_INT_PAC()
                 ' The PAC decision and its COM fallback are read from the custom device section,
                 ' not from this barcode's own section.
-                bBcIsPac = CBool(VisualBasic6_Support.lib_3libbase_clsRETINI_DefInstance.sRETINIgetVariable(VisualBasic6_Support.lib_3enum10_clsRETINIconst_DefInstance.sgRETINI_DEV_CUSTOM(), "b.is.pac", True))
+                bBcIsPac = VisualBasic6_Support.lib_3libbase_clsBaseCOM_DefInstance.bCOMcbool(VisualBasic6_Support.lib_3libbase_clsRETINI_DefInstance.sRETINIgetVariable(VisualBasic6_Support.lib_3enum10_clsRETINIconst_DefInstance.sgRETINI_DEV_CUSTOM(), "b.is.pac", True))
                 If bBcIsPac Then
                     tmBarcode(lBC).lIntType = lib_3enum10.InterfaceType.PacBarcode
                 Else
