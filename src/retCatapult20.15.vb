@@ -116,6 +116,7 @@ Partial Public Class retCatapult20
         Dim sShortName As String
         Dim sValue As String = ""
 		
+        On Error GoTo CustDispwarn
         '  name the device
         sShortName = VisualBasic6_Support.lib_3libbase_clsRETINI_DefInstance.sRETINIgetVariable(sDevice, "ShortName", False)
         ' A device without a ShortName is skipped, and neither flag is changed.
