@@ -19,6 +19,7 @@ Private Sub p_GetHandheldConfig(ByVal sDevice As String)
     sShortName = ""
     sInterface = ""
     sHandheldType = ""
+On Error GoTo ERROR1
 
     ' Reset before the ShortName check, so a device with no ShortName leaves the handheld type
     ' unknown.
@@ -243,6 +244,7 @@ Private Sub p_GetMscomConfig(ByVal sDevice As String, ByVal sPrefix As String, B
     Dim sVariable As String
     
     sVariable = ""
+On Error GoTo ERROR1
     ' Grows tmMSCOM up to lCommPort and clears every new slot. Existing entries keep their values,
     ' including bMScommLoaded.
     If lCommPort > VB6ArrayMethods.UBound6(tmMSCOM, 1) Then
