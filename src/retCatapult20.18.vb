@@ -9,6 +9,7 @@ Partial Class retCatapult20
     ' **********************************************************************************
     Private Sub p_GetPacConfig(ByVal sDevice As String)
         Dim bIsPac As Boolean, sPort As String, sShortName As String
+        On Error GoTo ERROR_HANDLER
 
         ' First determine if this device is handled by this module.
         sShortName = VisualBasic6_Support.lib_3libbase_clsRETINI_DefInstance.sRETINIgetVariable(sDevice, "ShortName", False)
