@@ -74,7 +74,7 @@ Partial Public Class retCatapult20
         tmRecPtr.sName = ""
         tmRecPtr.bSignature = False
         tmRecPtr.sDevPath = ""
-        If tmRecPtr.hUsb = cnINVALID_HANDLE_VALUE Then
+        If tmRecPtr.hUsb <> cnINVALID_HANDLE_VALUE Then
             p_UsbClosePrinter()
         End If
         tmRecPtr.sControlLanguage = ""
