@@ -108,7 +108,7 @@ Partial Public Class retCatapult20
             If OPOSScale.Claimed Then
                 OPOSScale.ReleaseDevice()
             End If
-            p_bOposClose(OPOSScale, tmMicr.sOPOSdescription)
+            p_bOposClose(OPOSScale, tmScale.sOPOSdescription)
         Catch ex As Exception
             frmError.Warning("retCatapult20.p_OposCloseScale", Err.Number, "Oops!")
         End Try
@@ -382,7 +382,7 @@ Partial Public Class retCatapult20
             If VB6Methods.Len6(smOposPinPadTrack2Data) > 0 Then
                 slTrack3Data = smOposPinPadTrack2Data
             ElseIf VB6Methods.Len6(smOposPinPadTrack1Data) > 0 Then
-                slTrack3Data = smOposPinPadTrack2Data
+                slTrack3Data = smOposPinPadTrack1Data
             Else
                 slTrack3Data = ""
             End If
