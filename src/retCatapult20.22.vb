@@ -817,7 +817,7 @@ ExitProc:
         Try
             If oHid.lHandle = -1 Then GoTo ExitProc
 
-            lRet = lib_3enum10_clsNativeMethodsHid_DefInstance.HidD_GetPreparsedData(oHid.lHandle, lPPD)    '14 bytes maximum.  LEAKS MEMORY!!! MUST BE CALLED AT FREE (FreePreparsedData)
+            lRet = lib_3enum10_clsNativeMethodsHid_DefInstance.HidD_GetPreparsedData(oHid.lHandle, lPPD)    '14 bytes maximum.  Released in the Finally block (FreePreparsedData)
             CopyMemory(alPPD(0), lPPD, 30)
             lRet = lib_3enum10_clsNativeMethodsHid_DefInstance.HidP_GetCaps(lPPD, oHid.oCapabilities)            'Capabilities struct holds data about the buffers that need to be allocated
 
@@ -828,6 +828,8 @@ ExitProc:
 
         Catch excp As Exception
             frmError.Warning("retCatapult20.p_HidGetDeviceCapabilities", Err.Number, "Oops!")
+        Finally
+            If lPPD <> 0 Then lib_3enum10_clsNativeMethodsHid_DefInstance.HidD_FreePreparsedData(lPPD)
         End Try
     End Sub
 End Class

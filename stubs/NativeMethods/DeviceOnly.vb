@@ -24,6 +24,10 @@ Namespace Global.lib_3enum10
             Return 0
         End Function
 
+        Public Shared Function HidD_FreePreparsedData(ByVal lPreparsedData As Integer) As Integer
+            Return 0
+        End Function
+
         Public Shared Function HidP_GetCaps(ByVal lPreparsedData As Integer, ByRef tCaps As HIDP_CAPS) As Integer
             Return 0
         End Function
