@@ -43,7 +43,7 @@ Partial Public Class retCatapult20
                 If lTickCount < lmHidReadCDTickMin Then
                     lmHidReadCDTickMin = lTickCount
                 End If
-                If lTickCount + 500 < lmHidReadCDTickMin Then
+                If CLng(lTickCount) < CLng(lmHidReadCDTickMin) + 500 Then
                     Exit Sub
                 End If
                 lmHidReadCDTickMin = lTickCount
