@@ -261,7 +261,7 @@ Partial Public Class retCatapult20
 
                 bmIbmEftVersionCheckComplete = True
                 If Len(smIbmEftResponseToCome) > 0 And _
-                    Strings.Left(smIbmEftResponseToCome & "1234", 4) = "07." Then
+                    Strings.Left(smIbmEftResponseToCome & "1234", 3) = "07." Then
                     smIbmEftDeviceId = "OPOS"
                     p_IbmEftVersionCheck()
                 Else
@@ -332,7 +332,7 @@ Partial Public Class retCatapult20
                             ' A first segment starting with 0 means the file was found, and the
                             ' rest of that segment is its length; -1 marks a missing file. Any
                             ' Chr(3) is stripped from the CRC.
-                            If Strings.Left(oParse.sGetSegment(1), 1) = 0 Then
+                            If Strings.Left(oParse.sGetSegment(1), 1) = "0" Then
                                 lmIbmEftLenEmvClessFile = CInt(Mid$(oParse.sGetSegment(1), 2))
                                 smIbmEftCrcEmvClessFile = oParse.sGetSegment(2)
                                 Call VisualBasic6_Support.lib_3libbase_clsBaseCOM_DefInstance.COMstringGSub(Chr(3), "", smIbmEftCrcEmvClessFile)
@@ -340,7 +340,7 @@ Partial Public Class retCatapult20
                                 lmIbmEftLenEmvClessFile = -1 'File not found
                             End If
                         Case "/HOST/EMVCONTACT.XML"
-                            If Strings.Left(oParse.sGetSegment(1), 1) = 0 Then
+                            If Strings.Left(oParse.sGetSegment(1), 1) = "0" Then
                                 lmIbmEftLenEmvContactFile = CInt(Mid$(oParse.sGetSegment(1), 2))
                                 smIbmEftCrcEmvContactFile = oParse.sGetSegment(2)
                                 Call VisualBasic6_Support.lib_3libbase_clsBaseCOM_DefInstance.COMstringGSub(Chr(3), "", smIbmEftCrcEmvContactFile)
