@@ -439,9 +439,10 @@ Partial Public Class retCatapult20
                 Else
                     'Unkown character tossit out
                     p_LogMsg("p_IbmEftReceive", "Received non-protocol character: " & p_sIbmEftFormatForLog(Strings.Left(smIbmEftReceiveBuf, 1)))
-                    ' The loop flag is not set here, so characters after the discarded one are
-                    ' examined only when more data arrives.
+                    ' The loop flag is set here, so characters after the discarded one are
+                    ' examined in the same pass.
                     smIbmEftReceiveBuf = Mid$(smIbmEftReceiveBuf, 2)
+                    bSpinForCompleteMessage = Len6(smIbmEftReceiveBuf) > 0
                 End If
             End While
 
