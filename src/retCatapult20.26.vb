@@ -73,7 +73,7 @@ Partial Public Class retCatapult20
                         End If
 
                         If tmPinPad.bEmvQuickChip Then 'opos 21 and quick chip 21 (OPOS_PINPAD_FORM_APPROVED = 15)
-                            Call p_IbmEftSendParm(0, 7, lmOPOS_PINPAD_FORM_APPROVED, 0, "0") 'success message flag
+                            Call p_IbmEftSendParm(0, 7, lmOPOS_PINPAD_FORM_APPROVED, 0, "1") 'success message flag
                         Else
                             Call p_IbmEftSendParm(0, 7, lmOPOS_PINPAD_FORM_APPROVED, 0, "0")
                         End If
