@@ -268,6 +268,7 @@ Partial Class retCatapult20
                 End If
             End If
         Catch ex As Exception
+            If nFile <> 0 Then VB6FileMethods.FileClose6(nFile)
             frmError.Warning("retCatapult20.p_bLoadBitmapFileIntoMemory", Err.Number, "Oops!")
         End Try
     End Function
