@@ -354,8 +354,11 @@ Partial Public Class retCatapult20
                     iVal = InStr(tmScale.sReceiveBuffer, vbCr)
                     ' Go on only when the first CR is at position 13, i.e. STX plus 11 bytes.
                     ' While no CR has arrived, the buffer keeps accumulating.
-                    If iVal <= 1 Then Exit Sub
-                    If iVal <> 13 Then Exit Sub
+                    If iVal = 0 Then Exit Sub
+                    If iVal <> 13 Then
+                        tmScale.sReceiveBuffer = Mid(tmScale.sReceiveBuffer, iVal + 1)
+                        Exit Sub
+                    End If
 
                     ' The weight is taken from after the STX, spaces are removed, and the loop
                     ' below cuts it at the first character that is not a digit or sign. For
@@ -398,7 +401,6 @@ Partial Public Class retCatapult20
 
                         tmScale.bInMotion = InStr(UCase(tmScale.sReceiveBuffer), "M") > 0
 
-                        tmScale.sReceiveBuffer = ""
                     Else
                         tmScale.sWeight = ""
                         tmScale.sUOM = ""
@@ -407,7 +409,7 @@ Partial Public Class retCatapult20
                     End If
 
                     iVal = InStr(tmScale.sReceiveBuffer, vbCr)
-                    If iVal > Len(tmScale.sReceiveBuffer) Then
+                    If iVal > 0 Then
                         tmScale.sReceiveBuffer = Mid(tmScale.sReceiveBuffer, iVal + 1)
                     Else
                         tmScale.sReceiveBuffer = ""
@@ -473,6 +475,7 @@ Partial Public Class retCatapult20
                         bTx = False
                         RaiseEvent HandheldStatus(egREThhStatusCodes.lgRET_HH_STATUS_HH2PC_GET_FILE_NAME, bTx)
                         If bTx Then
+                            If tmHandheld.bUploading Then VB6FileMethods.FileClose6(tmHandheld.iFD)
                             tmHandheld.bUploading = True
                             tmHandheld.bUploadComplete = False
                             tmHandheld.lBytesReceived = 0
@@ -511,6 +514,7 @@ Partial Public Class retCatapult20
             frmError.Warning("retCatapult20.p_ReceiveTelxon", Err.Number, "Oops!")
             ' After an error the upload is marked stopped and status 0 is raised so listeners can
             ' reset.
+            If tmHandheld.bUploading Then VB6FileMethods.FileClose6(tmHandheld.iFD)
             tmHandheld.bUploading = False
             RaiseEvent HandheldStatus(0, bTx)
 
