@@ -291,6 +291,7 @@ Partial Public Class retCatapult20 ' 3RET20 - Hardware communication methods
                 Do While smTcpRecMonState = smTCP_STATE_CONNECTING
                     If GetTickCount() > lRecMonConnectStart + 250 Then
                         smTcpRecMonState = smTCP_STATE_DISCONNECTED
+                        If omSocket IsNot Nothing Then omSocket.Close()
                     Else
                         VisualBasic6_Support.lib_3libbase_clsBaseCOM_DefInstance.COMdoEvents(1)
                     End If
@@ -321,9 +322,9 @@ Partial Public Class retCatapult20 ' 3RET20 - Hardware communication methods
                             Exit Sub
                         End If
 
-                        ' Shutdown before Close lets pending data go out. On a socket that never
-                        ' connected it throws, and the Catch still marks the monitor disconnected.
-                        omSocket.Shutdown(SocketShutdown.Both)
+                        ' Shutdown before Close lets pending data go out. A socket that never
+                        ' connected is only closed.
+                        If omSocket.Connected Then omSocket.Shutdown(SocketShutdown.Both)
                         omSocket.Close()
                         smTcpRecMonState = smTCP_STATE_DISCONNECTED
                         bmTcpRecMonOpen = False
