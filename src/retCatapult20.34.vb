@@ -355,7 +355,7 @@ Partial Public Class retCatapult20
                 sData = ""
                 If g > 1 Then sData = Mid(sWork, 1, g - 1)
                 sData = sData & tmRecPtrCodes.sAlternateColor
-                If Len6(sWork) > g Then sData = sData & Mid(sWork, g, j - g + 1)
+                If Len6(sWork) >= g Then sData = sData & Mid(sWork, g, j - g + 1)
                 sData = sData & tmRecPtrCodes.sPrimaryColor
                 If Len6(sWork) > j Then sData = sData & Mid(sWork, j + 1)
             End If
@@ -406,6 +406,7 @@ Partial Public Class retCatapult20
 
             p_bWriteMemoryBitmapToFile = True
         Catch ex As Exception
+            If iFile <> 0 Then FileClose6(iFile)
             My.Forms.frmError.Warning("retCatapult20.p_bWriteMemoryBitmapToFile", Err.Number, "Oops!")
         End Try
     End Function
