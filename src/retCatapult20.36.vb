@@ -287,10 +287,11 @@ Partial Public Class retCatapult20
                             ' BUG 3139. ADDED INLINE COM ERROR PRINTING TO THE DEBUG FILE.
                             frmError.Warning("p_bOpenMsCommPort", -1, "Can't set up PAC port: " & VB6.lib_3enum10_clsNativeMethodsKernel32_DefInstance.GetLastError())
                         End If 'If GetCommState(...) = 0 Then
-                        ' The same &H1800 OR as in p_bOpenCommPort. Only the two flag bits change,
-                        ' and every other DCB field goes back as GetCommState returned it. Keep
-                        ' the two routines in step when either one changes.
-                        tDCB.Bits1 = tDCB.Bits1 Or (&H1000 Or &H800)
+                        ' This sets fBinary (&H1) and clears fNull (&H800), so null bytes are kept
+                        ' and the RTS control field stays as the open set it. Every other DCB field
+                        ' goes back as GetCommState returned it. Keep the two routines in step when
+                        ' either one changes.
+                        tDCB.Bits1 = (tDCB.Bits1 Or &H1) And Not &H800
                         If VB6.lib_3enum10_clsNativeMethodsKernel32_DefInstance.SetCommState(MSComm(lPort).CommID, tDCB) = 0 Then
                             frmError.Warning("p_bOpenMsCommPort", -1, "Can't set up PAC port: " & VB6.lib_3enum10_clsNativeMethodsKernel32_DefInstance.GetLastError())
                         End If
