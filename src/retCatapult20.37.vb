@@ -480,7 +480,7 @@ ERROR_p_PinPadVersionCheck:
             ' from the pad after the port was reopened.
             If VB6Methods.Len6(smPinpadWaitForRebootOnlineMsg) > 0 Then
                 smPinpadWaitForRebootOnlineMsg = ""
-                lmPinpadWaitForRebootState = 0
+                llState = 0
                 bmPinPadDownloadWaitForReboot = False
                 blRaiseEvent = True
             End If
