@@ -436,7 +436,7 @@ Private Sub OPOSBarcode_DataEvent(ByVal Status As Integer) Handles OPOSBarcode.D
 
   '****  Eliminate the first char if it's the SignatureBegin char
   '       To handle this -> **** .SigBegin = False ****
-  If Asc(Strings.Left(sTemp, 1)) = FS_ Then
+  If Len(sTemp) > 0 AndAlso Asc(Strings.Left(sTemp, 1)) = FS_ Then
     sTemp = Mid(sTemp, 2, Len(sTemp) - 1)
   End If
 
