@@ -419,7 +419,7 @@ Partial Public Class retCatapult20
                 p_IbmEftSend("51.33", False)
                 lmIbmEftErrorBellTime = (GetTickCount / 10) + 100
             End If
-            bTimerTickActionPending = lmIbmEftErrorBellCount = 0
+            If lmIbmEftErrorBellCount > 0 Then bTimerTickActionPending = False
         End If
 
         If bmEmvPollForCardRemoval Then
