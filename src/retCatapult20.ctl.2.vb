@@ -35,6 +35,7 @@ Partial Public Class retCatapult20
 			' 19778 is the "BM" signature of a bitmap file, read as a little-endian 16-bit value.
 			If tlFileHdrVar.iBfType <> 19778 Then
 				sErrorMessage = "Not a bitmap."
+				VB6FileMethods.FileClose6(hFile)
 				GoTo eventExit
 			End If
 			VB6FileMethods.FileGet6(hFile, tlBmpVar.oBMIH, 15, False, False)
@@ -50,17 +51,17 @@ Partial Public Class retCatapult20
 					' 8-bit.
 					lHeaderEnd = lHeaderEnd + 8
 					ReDim tlBmpVar.oRGBquad(1)
-					VB6FileMethods.FileGet6(hFile, tlBmpVar.oRGBquad, -1, False, False)
+					VB6FileMethods.FileGet6(hFile, tlBmpVar.oRGBquad, 15 + tlBmpVar.oBMIH.lBiSize, False, False)
 				Case 4
 					tlBmpVar.lPaddedRowLen = ((tlBmpVar.oBMIH.lBiWidth + 1) \ 2 + 3) And Not 3
 					lHeaderEnd = lHeaderEnd + 64
 					ReDim tlBmpVar.oRGBquad(15)
-					VB6FileMethods.FileGet6(hFile, tlBmpVar.oRGBquad, -1, False, False)
+					VB6FileMethods.FileGet6(hFile, tlBmpVar.oRGBquad, 15 + tlBmpVar.oBMIH.lBiSize, False, False)
 				Case 8
 					tlBmpVar.lPaddedRowLen = (tlBmpVar.oBMIH.lBiWidth + 3) And Not 3
 					lHeaderEnd = lHeaderEnd + 1024
 					ReDim tlBmpVar.oRGBquad(255)
-					VB6FileMethods.FileGet6(hFile, tlBmpVar.oRGBquad, -1, False, False)
+					VB6FileMethods.FileGet6(hFile, tlBmpVar.oRGBquad, 15 + tlBmpVar.oBMIH.lBiSize, False, False)
 				Case 24
 					' No palette for 24 bits. Width 101 gives 303 bytes, padded to 304.
 					tlBmpVar.lPaddedRowLen = (tlBmpVar.oBMIH.lBiWidth * 3 + 3) And Not 3
@@ -68,12 +69,13 @@ Partial Public Class retCatapult20
 			' The pixel data is taken as everything from lHeaderEnd to the end of the file. The
 			' upper bound LOF - lHeaderEnd gives exactly that many bytes.
 			ReDim tlBmpVar.xPixels(VB6FileMethods.LOF6(hFile) - lHeaderEnd)
-			VB6FileMethods.FileGet6(hFile, tlBmpVar.xPixels, -1, False, False)
+			VB6FileMethods.FileGet6(hFile, tlBmpVar.xPixels, lHeaderEnd, False, False)
 			VB6FileMethods.FileClose6(hFile)
 			p_ESCPOSgraphicDownloadFromMemory(sGraphicName, tlBmpVar, True)
 			bpRC = True
 		Catch ex As Exception
 			frmError.Warning("retCatapult20.p_bESCPOSgraphicDownload", Err.Number, "Oops!")
+			If hFile <> 0 Then VB6FileMethods.FileClose6(hFile)
 			sErrorMessage = Err.Description
 		End Try
 eventExit:
@@ -270,6 +272,7 @@ eventExit:
 					ReDim Preserve smExtAidCardTypes(lmExtAidCount)
 					ReDim Preserve lmExtAidPriorities(lmExtAidCount)
 					smExtAidTags(lmExtAidCount) = ""
+					lmExtAidPriorities(lmExtAidCount) = 0
 					slWork2 = slWork
 					' Every AID counts as credit unless it starts with one of the debit AIDs
 					' below.
