@@ -244,7 +244,7 @@ Partial Public Class retCatapult20
 
             'If it's Black, Return 1
             'If it's White, Return 0
-            lRGB = p_lGetInBitMapRGB(oBitmap, lRowIdx, lColIdx, lBlue, lGreen, lRed)
+            lRGB = p_lGetInBitMapRGB(oBitmap, lRowIdx, lColIdx, lRed, lGreen, lBlue)
             Select Case lColor
                 Case 1
                     If lRGB = 0 Then
@@ -261,7 +261,7 @@ Partial Public Class retCatapult20
                     'If it is not white or black and one color has at least 2x
                     'the other two, it is dithered to Black so it is printable.
                     If Not (lRGB = 0 Or lRGB = 16777215) Then
-                        If lBlue > lRed * 2 And lBlue > lGreen * 2 Then p_lGetInBitMapBit = 1
+                        If lRed > lBlue * 2 And lRed > lGreen * 2 Then p_lGetInBitMapBit = 1
                     End If
             End Select
         Catch ex As Exception
@@ -371,9 +371,9 @@ Partial Public Class retCatapult20
             p_lGetLongEmbeddedInStr = 0
             sTemp = "&H"
             sTemp = sTemp & Hex$(Asc(Mid$(sStr, lOffset + 3, 1)))
-            sTemp = sTemp & Hex$(Asc(Mid$(sStr, lOffset + 2, 1)))
-            sTemp = sTemp & Hex$(Asc(Mid$(sStr, lOffset + 1, 1)))
-            sTemp = sTemp & Hex$(Asc(Mid$(sStr, lOffset + 0, 1)))
+            sTemp = sTemp & Strings.Right("0" & Hex$(Asc(Mid$(sStr, lOffset + 2, 1))), 2)
+            sTemp = sTemp & Strings.Right("0" & Hex$(Asc(Mid$(sStr, lOffset + 1, 1))), 2)
+            sTemp = sTemp & Strings.Right("0" & Hex$(Asc(Mid$(sStr, lOffset + 0, 1))), 2)
             lTemp = VisualBasic6_Support.lib_3libbase_clsBaseCOM_DefInstance.lCOMclng(sTemp)
             p_lGetLongEmbeddedInStr = lTemp
         Catch ex As Exception
@@ -396,7 +396,7 @@ Partial Public Class retCatapult20
             p_iGetIntEmbeddedInStr = 0
             sTemp = "&H"
             sTemp = sTemp & Hex$(Asc(Mid$(sStr, lOffset + 1, 1)))
-            sTemp = sTemp & Hex$(Asc(Mid$(sStr, lOffset + 0, 1)))
+            sTemp = sTemp & Strings.Right("0" & Hex$(Asc(Mid$(sStr, lOffset + 0, 1))), 2)
             iTemp = VisualBasic6_Support.lib_3libbase_clsBaseCOM_DefInstance.iCOMcint(VisualBasic6_Support.lib_3libbase_clsBaseCOM_DefInstance.lCOMclng(sTemp))
             p_iGetIntEmbeddedInStr = iTemp
         Catch ex As Exception
