@@ -121,6 +121,7 @@ Private Sub p_GetMagstripeConfig(ByVal sDevice As String)
     Dim sShortName   As String
     Dim sInterface   As String
     
+On Error GoTo ERROR1
     sShortName = lib_3libbase_clsRETINI_DefInstance.sRETINIgetVariable(sDevice, "ShortName", False)
     sInterface = ""
     If VB6Methods.Len6(sShortName) = 0 Then Exit Sub
@@ -138,7 +139,7 @@ Private Sub p_GetMagstripeConfig(ByVal sDevice As String)
         Case lib_3enum10_clsRETINIconst_DefInstance.sgRETINI_INT_PAC
             ' The setting text is converted to Boolean. It decides between a PAC reader and a COM
             ' reader.
-            n  = lib_3libbase_clsRETINI_DefInstance.sRETINIgetVariable(lib_3enum10_clsRETINIconst_DefInstance.sgRETINI_DEV_CUSTOM, "b.is.pac", True)
+            n  = lib_3libbase_clsBaseCOM_DefInstance.bCOMcbool(lib_3libbase_clsRETINI_DefInstance.sRETINIgetVariable(lib_3enum10_clsRETINIconst_DefInstance.sgRETINI_DEV_CUSTOM, "b.is.pac", True))
             If n Then
                 tmMagstripe(l).lIntType =cgINT_PAC
             Else 'if PdQComm isn't installed just Confuse the customer further by configuring a Com wedge
@@ -184,6 +185,7 @@ Private Sub p_GetMicrConfig(ByVal sDevice As String)
     
     sShortName = ""
     sInterface = ""
+On Error GoTo ERROR1
 
     ' Set before the ShortName check, so it is reset even when no MICR is configured.
     bmMicrFirstArm = True      'Assume first arm of ejector event
