@@ -101,7 +101,7 @@ Partial Public Class retCatapult20
             Case lib_3enum10_clsRETINIconst_DefInstance.sgRETINI_INT_PAC
                 ' When this flag is true the type is 3 with no port. Otherwise the device is
                 ' handled as a COM port, read from the custom device section rather than sDevice.
-                bFalseSig = lib_3libbase_clsRETINI_DefInstance.sRETINIgetVariable(lib_3enum10_clsRETINIconst_DefInstance.sgRETINI_DEV_CUSTOM, "b.is.pac", True)
+                bFalseSig = lib_3libbase_clsBaseCOM_DefInstance.bCOMcbool(lib_3libbase_clsRETINI_DefInstance.sRETINIgetVariable(lib_3enum10_clsRETINIconst_DefInstance.sgRETINI_DEV_CUSTOM, "b.is.pac", True))
                 If bFalseSig = True Then
                     tmRecPtr.lIntType = 3
                 Else
