@@ -123,11 +123,11 @@ Partial Public Class retCatapult20
                             ' BUG 3139. ADDED INLINE COM ERROR PRINTING TO THE DEBUG FILE.
                             frmError.Warning("p_bOpenCommPort", -1, "Can't set up PAC port: " & VB6.lib_3enum10_clsNativeMethodsKernel32_DefInstance.GetLastError())
                         End If 'If GetCommState(...) = 0 Then
-                        ' The DCB read just above is changed only by OR-ing in &H1000 Or &H800,
-                        ' which is &H1800, so every other field Windows returned for this port is
-                        ' written back unchanged. Both bits are set together; the comment above
-                        ' explains why each is needed for the binary protocol on the PAC ports.
-                        tDCB.Bits1 = tDCB.Bits1 Or (&H1000 Or &H800)
+                        ' This sets fBinary (&H1) and clears fNull (&H800), so null bytes are kept
+                        ' and the RTS control field stays as the open set it. Every other DCB field
+                        ' goes back as GetCommState returned it; the comment above explains why
+                        ' the binary protocol on the PAC ports needs both.
+                        tDCB.Bits1 = (tDCB.Bits1 Or &H1) And Not &H800
                         If VB6.lib_3enum10_clsNativeMethodsKernel32_DefInstance.SetCommState(Comm(lPort).CommID, tDCB) = 0 Then
                             frmError.Warning("p_bOpenCommPort", -1, "Can't set up PAC port: " & VB6.lib_3enum10_clsNativeMethodsKernel32_DefInstance.GetLastError())
                         End If
