@@ -240,21 +240,21 @@ Partial Class retCatapult20
                             ' rounds up to 16.
                             oBitmap.lPaddedRowLen = ((oBitmap.oBMIH.lBiWidth + 7) \ 8 + 3) And &HFFFFFFFC
                             ' Palettes hold 2, 16 or 256 four-byte entries, which gives 8, 64 or
-                            ' 1024 header bytes. Reading with -1 continues from the end of the
-                            ' info header.
+                            ' 1024 header bytes. The palette is read from the end of the info
+                            ' header, whatever its size.
                             lHeaderSize += 8
                             ReDim oBitmap.oRGBquad(1)
-                            VB6FileMethods.FileGet6(nFile, oBitmap.oRGBquad, -1, False, False)
+                            VB6FileMethods.FileGet6(nFile, oBitmap.oRGBquad, 15 + oBitmap.oBMIH.lBiSize, False, False)
                         Case 4
                             oBitmap.lPaddedRowLen = ((oBitmap.oBMIH.lBiWidth + 1) \ 2 + 3) And &HFFFFFFFC
                             lHeaderSize += 64
                             ReDim oBitmap.oRGBquad(15)
-                            VB6FileMethods.FileGet6(nFile, oBitmap.oRGBquad, -1, False, False)
+                            VB6FileMethods.FileGet6(nFile, oBitmap.oRGBquad, 15 + oBitmap.oBMIH.lBiSize, False, False)
                         Case 8
                             oBitmap.lPaddedRowLen = (oBitmap.oBMIH.lBiWidth + 3) And &HFFFFFFFC
                             lHeaderSize += 1024
                             ReDim oBitmap.oRGBquad(255)
-                            VB6FileMethods.FileGet6(nFile, oBitmap.oRGBquad, -1, False, False)
+                            VB6FileMethods.FileGet6(nFile, oBitmap.oRGBquad, 15 + oBitmap.oBMIH.lBiSize, False, False)
                         Case 24
                             ' 24-bit images have no palette. For example, a width of 10 gives 30 +
                             ' 3 = 33, which masks down to 32. Any other bit count leaves
@@ -262,7 +262,7 @@ Partial Class retCatapult20
                             oBitmap.lPaddedRowLen = ((oBitmap.oBMIH.lBiWidth * 3) + 3) And &HFFFFFFFC
                     End Select
                     ReDim oBitmap.xPixels(VB6FileMethods.LOF6(nFile) - lHeaderSize)
-                    VB6FileMethods.FileGet6(nFile, oBitmap.xPixels, -1, False, False)
+                    VB6FileMethods.FileGet6(nFile, oBitmap.xPixels, lHeaderSize, False, False)
                     VB6FileMethods.FileClose6(nFile)
                     p_bLoadBitmapFileIntoMemory = True
                 End If
