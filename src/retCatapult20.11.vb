@@ -3,8 +3,7 @@ Imports CodeArchitects.VB6Library
 Partial Public Class retCatapult20
     Inherits VB6UserControl
 
-    Private d As Boolean
-    Private f As String
+    Private bmRecPtrColorRange As Boolean
 
     Public Sub CddClearReceipt()
         Try

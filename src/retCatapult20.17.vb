@@ -7,9 +7,7 @@ Partial Public Class retCatapult20
     '****************************************************************
     ' Module data
     '****************************************************************
-    Private l As String
-    Private s As Boolean
-    Private z As Boolean
+    Private bmPacMultipleSelectsRead As Boolean
 
 Private Sub p_GetHandheldConfig(ByVal sDevice As String)
     Dim sShortName    As String

@@ -12,9 +12,6 @@ Partial Public Class retCatapult20
     'local type and memory variable for current receipt printer location
     'local type and memory variables for spool IBMEFT response file processing
     'OPOS Pin Pad Track data
-    Dim h As Boolean
-    Dim k As Boolean
-    Dim w As Integer
 #End Region
 
 #Region " Functions "

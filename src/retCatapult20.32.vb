@@ -36,8 +36,6 @@ Partial Public Class retCatapult20
     '##MODULE_DATE("20140612")
     '##MODULE_REL_NO("27.1013.64.0")
 
-    Private r As Boolean
-    Private x As Boolean
 
 #Region "Const"
 

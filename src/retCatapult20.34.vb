@@ -23,9 +23,9 @@ Partial Public Class retCatapult20
 
 #Region " Declarations "
 
-    Private g As Integer
-    Private j As Integer
-    Private p As Boolean
+    Private lmRecPtrColorFirstCol As Integer
+    Private lmRecPtrColorLastCol As Integer
+    Private bmRecPtrSigLinesSkipped As Boolean
 
 #End Region
 
@@ -227,17 +227,17 @@ Partial Public Class retCatapult20
             Select Case UCase(oParse.sGetSegment(1))
                 Case "CRD"
                     If UCase(oParse.sGetSegment(2)) = "RED" Then
-                        d = True
-                        g = oParse.lGetSegment(5)
-                        j = oParse.lGetSegment(6)
+                        bmRecPtrColorRange = True
+                        lmRecPtrColorFirstCol = oParse.lGetSegment(5)
+                        lmRecPtrColorLastCol = oParse.lGetSegment(6)
                         ' A missing segment reads as zero, so the colour range defaults to columns
                         ' 1 to 200.
-                        If g = 0 Then g = 1
-                        If j = 0 Then j = 200
+                        If lmRecPtrColorFirstCol = 0 Then lmRecPtrColorFirstCol = 1
+                        If lmRecPtrColorLastCol = 0 Then lmRecPtrColorLastCol = 200
                     End If
-                ' CRDRED turns colour on but keeps the previous g and j.
+                ' CRDRED turns colour on but keeps the previous first and last columns.
                 Case "CRDRED"
-                    d = True
+                    bmRecPtrColorRange = True
                 Case "CUT"
                     bCutPaper = Len6(tmRecPtrCodes.sCutPaper) > 0
                 Case "BAR"
@@ -254,7 +254,7 @@ Partial Public Class retCatapult20
                     bResult = True
                 Case "SIG"
                     If p_bIfPrintSigLine(sData) Then
-                        p = False
+                        bmRecPtrSigLinesSkipped = False
                         ' When segment 7 is not a date, every later field sits one position
                         ' further right, hence the shifted indexes.
                         If VisualBasic6_Support.lib_3libbase_clsBaseDATE_DefInstance.bDATEisDate(VisualBasic6_Support.lib_3libbase_clsBaseDATE_DefInstance.qDATEparseUnknown(oParse.sGetSegment(7))) Then
@@ -263,20 +263,20 @@ Partial Public Class retCatapult20
                             p_PrintSignature(oParse.sGetSegment(2), oParse.sGetSegment(4), VisualBasic6_Support.lib_3libbase_clsBaseDATE_DefInstance.qDATEparseUnknown(oParse.sGetSegment(8)), oParse.sGetSegment(10), CInt(oParse.sGetSegment(11)), oParse.lGetSegment(12), oParse.lGetSegment(13))
                         End If
                     Else
-                        ' While p is set, lines starting "Name:" are dropped and blank lines
+                        ' While this flag is set, lines starting "Name:" are dropped and blank lines
                         ' return False. This lasts until END or a SIG whose line prints.
-                        p = True
+                        bmRecPtrSigLinesSkipped = True
                     End If
                 Case "SIGNATURE"
                     If p_bIfPrintSigLine(sData) Then
-                        p = False
+                        bmRecPtrSigLinesSkipped = False
                         p_PrintSignature(oParse.sGetSegment(2), oParse.sGetSegment(4), VisualBasic6_Support.lib_3libbase_clsBaseDATE_DefInstance.qDATEparseUnknown(oParse.sGetSegment(7)), oParse.sGetSegment(9), CInt(oParse.sGetSegment(10)), oParse.lGetSegment(11), oParse.lGetSegment(12))
                     Else
-                        p = True
+                        bmRecPtrSigLinesSkipped = True
                     End If
                 Case "END"
-                    d = False
-                    p = False
+                    bmRecPtrColorRange = False
+                    bmRecPtrSigLinesSkipped = False
                 Case "LOGO"
                     p_RecPtrQueue(p_sRecPtrGraphicPrint(oParse.sGetSegment(2)))
                 Case "GRAPHIC"
@@ -288,7 +288,7 @@ Partial Public Class retCatapult20
             sData = ""
         End If
 
-        If p Then
+        If bmRecPtrSigLinesSkipped Then
             If VB.Left(sData & Space(5), 5) = "Name:" Then sData = ""
             If Len6(Trim(sData)) = 0 Then bResult = False
         End If
@@ -346,18 +346,18 @@ Partial Public Class retCatapult20
             End If
         Loop
 
-        ' Colour marks columns g to j of the already translated line, so escape bytes count as
-        ' columns. Example: g=5 and j=10 on "ABCDEFGHIJKL" give "ABCD", alternate colour,
+        ' Colour marks the first to the last column of the already translated line, so escape bytes
+        ' count as columns. Example: columns 5 to 10 on "ABCDEFGHIJKL" give "ABCD", alternate colour,
         ' "EFGHIJ", primary colour, "KL". Nothing changes unless both colour codes exist.
-        If d Then
+        If bmRecPtrColorRange Then
             If Len6(tmRecPtrCodes.sAlternateColor) > 0 And Len6(tmRecPtrCodes.sPrimaryColor) > 0 Then
                 sWork = sData
                 sData = ""
-                If g > 1 Then sData = Mid(sWork, 1, g - 1)
+                If lmRecPtrColorFirstCol > 1 Then sData = Mid(sWork, 1, lmRecPtrColorFirstCol - 1)
                 sData = sData & tmRecPtrCodes.sAlternateColor
-                If Len6(sWork) >= g Then sData = sData & Mid(sWork, g, j - g + 1)
+                If Len6(sWork) >= lmRecPtrColorFirstCol Then sData = sData & Mid(sWork, lmRecPtrColorFirstCol, lmRecPtrColorLastCol - lmRecPtrColorFirstCol + 1)
                 sData = sData & tmRecPtrCodes.sPrimaryColor
-                If Len6(sWork) > j Then sData = sData & Mid(sWork, j + 1)
+                If Len6(sWork) > lmRecPtrColorLastCol Then sData = sData & Mid(sWork, lmRecPtrColorLastCol + 1)
             End If
         End If
 

@@ -22,10 +22,10 @@ Partial Public Class retCatapult20
 
   'The ICT200 uses three different download commands, although we only call the first one
 
-  Private aa As Boolean
-  Private ab As Boolean
-  Private ac As Boolean
-  Private ad As Boolean
+  Private bmPacYCableOptionRead As Boolean
+  Private bmPinPadOriginalProtocolRead As Boolean
+  Private bmSkuLinePartModeRead As Boolean
+  Private bmPinpadFieldsCntRead As Boolean
 
   Protected Overrides Sub UserControl_Initialize_VB6()
     'see initialization function to confirm that these variables are not initializing to their VBC intrinsic default values
@@ -90,53 +90,53 @@ Partial Public Class retCatapult20
 
   'lazy-loaded ini settings
   Private Function p_bPacMultipleSelects() As Boolean
-    If z Then
+    If bmPacMultipleSelectsRead Then
       p_bPacMultipleSelects = bmPacMultipleSelects
     Else
       bmPacMultipleSelects = lib_3libbase_clsBaseINI_DefInstance.bINIsysReadBoolean("Preferences", "PacMultipleSelects", True)
       p_bPacMultipleSelects = bmPacMultipleSelects
-      z = True
+      bmPacMultipleSelectsRead = True
     End If
   End Function
 
   Private Function p_lPacYCableOption() As Integer
-    If aa Then
+    If bmPacYCableOptionRead Then
       p_lPacYCableOption = lmPacYCableOption
     Else
       lmPacYCableOption = lib_3libbase_clsBaseINI_DefInstance.lINIsysReadLong("Preferences", "PacYCableOption", 6)
       p_lPacYCableOption = lmPacYCableOption
-      aa = True
+      bmPacYCableOptionRead = True
     End If
   End Function
 
   Private Function p_bPinPadOriginalProtocol() As Boolean
-    If ab Then
+    If bmPinPadOriginalProtocolRead Then
       p_bPinPadOriginalProtocol = bmPinPadOriginalProtocol
     Else
       bmPinPadOriginalProtocol = lib_3libbase_clsBaseINI_DefInstance.bINIsysGetPreference("PinPadOriginalProtocol", True)
       p_bPinPadOriginalProtocol = bmPinPadOriginalProtocol
-      ab = True
+      bmPinPadOriginalProtocolRead = True
     End If
   End Function
 
   Private Function p_lSkuLinePartMode() As Boolean
-    If ac Then
+    If bmSkuLinePartModeRead Then
       p_lSkuLinePartMode = CBool(lmSkuLinePartMode)
     Else
       lmSkuLinePartMode = lib_3libbase_clsBaseINI_DefInstance.lINIsysGetPreference("SkuLinePart_Mode", 1)
       p_lSkuLinePartMode = CBool(lmSkuLinePartMode)
-      ac = True
+      bmSkuLinePartModeRead = True
     End If
   End Function
 
   Private Function p_lPinpadFieldsCnt() As Integer
-    If ad Then
+    If bmPinpadFieldsCntRead Then
       p_lPinpadFieldsCnt = lmPinpadFieldsCnt
     Else
       'the record count is set by the def fieldstat program
       p_PinpadParseFieldDefFile()
       p_lPinpadFieldsCnt = lmPinpadFieldsCnt
-      ad = True
+      bmPinpadFieldsCntRead = True
     End If
   End Function
 
