@@ -565,9 +565,9 @@ Partial Public Class retCatapult20
             Select Case tmSound.lIntType
                 Case 3
                     RingBell(43, 1)
-                    RingBell(lmIBM_EFT_POLL_SIG_CAP, 1)
+                    RingBell(50, 1)
                     RingBell(43, 1)
-                    RingBell(lmIBM_EFT_POLL_SIG_CAP, 1)
+                    RingBell(50, 1)
                 Case 8
                     p_QueueAdd(8, -1, 4, 0, 0)
                 Case 9

@@ -139,7 +139,7 @@ Dim iHiByte As Integer
     ' then skipped.
     For iNdx = 1 To Len6(sData)
       iTemp1 = Asc(Mid(sData, iNdx, 1))
-      If iTemp1 >= lmSIGNATURE_BITMAP_HEIGHT And iTemp1 <= 111 Then
+      If iTemp1 >= 96 And iTemp1 <= 111 Then
         'It's a start byte, so 1st data is offset
         iSigStartByteX = CInt(((iTemp1 And &HC) / 4) * 512)
         iSigStartByteY = CInt(((iTemp1) And &H3) * 512)
@@ -269,7 +269,7 @@ Dim iHiByte As Integer
     iYmax = 0
     For iNdx = 1 To Len6(sData)
       iTemp1 = Asc(Mid(sData, iNdx, 1))
-      If iTemp1 >= lmSIGNATURE_BITMAP_HEIGHT And iTemp1 <= 111 Then
+      If iTemp1 >= 96 And iTemp1 <= 111 Then
         'It's a start byte
         iSigStartByteX = CInt(((iTemp1 And &HC) / 4) * 512)
         iSigStartByteY = CInt(((iTemp1) And &H3) * 512)

@@ -184,8 +184,8 @@ DoError:
       'newmenu/sign if capable and signature considered card read
 
       If _
-          Mid(sMessage & Space(lmIBM_EFT_POLL_SIG_CAP), 40, 1) = "1" And _
-      Mid(sMessage & Space(lmIBM_EFT_POLL_SIG_CAP), 42, 1) = "C" Then
+          Mid(sMessage & Space(50), 40, 1) = "1" And _
+      Mid(sMessage & Space(50), 42, 1) = "C" Then
 
         Call p_ExtAidSteer()
 

@@ -94,7 +94,7 @@ Partial Public Class retCatapult20
         tmRecPtr.bOposSlipFix = False
         tmRecPtr.lBarcodeSymbology = PTR_BCS_Code128_Parsed
         tmRecPtr.lBarcodeMapMode = 3 'Bug Fix #129 May 27, 2015 'barcode JPOS too large
-        tmRecPtr.lBarcodeHeight = lmIBM_EFT_RETRY_COUNT 'Bug Fix #129 May 27, 2015 'barcode JPOS too large
+        tmRecPtr.lBarcodeHeight = 300 'Bug Fix #129 May 27, 2015 'barcode JPOS too large
         tmRecPtr.lBarcodeWidth = 1200 'NOV 2015
         sInterface = lib_3libbase_clsRETINI_DefInstance.sRETINIgetVariable(sDevice, "Interface", True)
         Select Case sInterface

@@ -134,7 +134,7 @@ Partial Public Class retCatapult20
         'TcpCash1
         '
         Me.TcpCash1.Name = "TcpCash1"
-        Me.TcpCash1.Location = New System.Drawing.Point(lmSIGNATURE_BITMAP_HEIGHT, 304)
+        Me.TcpCash1.Location = New System.Drawing.Point(96, 304)
         Me.TcpCash1.LocalDotAddr = ""
         Me.TcpCash1.Font = New System.Drawing.Font("Calibri", 11.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         '
@@ -218,7 +218,7 @@ Partial Public Class retCatapult20
         'OPOSBarcode
         '
         Me.OPOSBarcode.Name = "OPOSBarcode"
-        Me.OPOSBarcode.Location = New System.Drawing.Point(lmIBM_EFT_POLL_AMOUNT_DUE, 160)
+        Me.OPOSBarcode.Location = New System.Drawing.Point(200, 160)
         Me.OPOSBarcode.OcxState = CType(resources.GetObject("OPOSBarcode.OcxState"), System.Windows.Forms.AxHost.State)
         '
         'OPOSPrinter

@@ -227,12 +227,12 @@ Partial Class retCatapult20
                     ' The info header starts at byte 15 (1-based) because the file header before
                     ' it is 14 bytes.
                     VB6FileMethods.FileGet6(nFile, oBitmap.oBMIH, 15, False, False)
-                    ' The constant adds 15, which is one more than the 14-byte file header;
+                    ' 15 is one more than the 14-byte file header;
                     ' because ReDim bounds are inclusive, xPixels then holds exactly the bytes
                     ' after the headers and palette. For example, with a 40-byte info header and 8
                     ' bits per pixel, 15 + 40 + 1024 = 1079, so xPixels(LOF - 1079) has LOF - 1078
                     ' elements.
-                    lHeaderSize = lmOPOS_PINPAD_FORM_APPROVED + oBitmap.oBMIH.lBiSize
+                    lHeaderSize = 15 + oBitmap.oBMIH.lBiSize
                     Select Case oBitmap.oBMIH.iBiBitCount
                         Case 1
                             ' Bitmap rows are padded to a multiple of 4 bytes. For example, a

@@ -422,7 +422,7 @@ ERROR_p_PinPadVersionCheck:
         End If
 
         If lmPinpadWaitForRebootState = 1 Then
-            If tlTime > lmPinpadWaitForRebootTime + lmIBM_EFT_POLL_AMOUNT_DUE Then
+            If tlTime > lmPinpadWaitForRebootTime + 200 Then
                 p_LogMsg("Reboot", "Closing port")
                 lmPinpadWaitForRebootTime = tlTime
                 'Close all ports

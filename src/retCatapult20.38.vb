@@ -412,7 +412,7 @@ Partial Public Class retCatapult20
             Case VB6.Enums.SoundType.soPAC
                 ' The PAC is given 7000 - 23 * lTone and lDuration * 50. The defaults, 174 and 2,
                 ' give 2998 and 100. The tone range 1..255 maps to 6977 down to 1135.
-                VisualBasic6_Support.lib_3enum10_clsNativeMethods3hpac32_DefInstance.PACBell(7000 - 23 * lTone, lDuration * lmIBM_EFT_POLL_SIG_CAP)
+                VisualBasic6_Support.lib_3enum10_clsNativeMethods3hpac32_DefInstance.PACBell(7000 - 23 * lTone, lDuration * 50)
         End Select
 
         'if a barcode is armed, zap the bell by toggling dtrenable.

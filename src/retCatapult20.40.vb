@@ -33,7 +33,7 @@ Partial Public Class retCatapult20
                 SigPlus1.ClearTablet()
                 SigPlus1.LCDWriteBitmap(0, 2, 0, 20, 240, 44, VB6Support.GetPictureHandle6(imgSign.Picture))
                 SigPlus1.LCDWriteBitmap(0, 2, 207, 4, 21, 11, VB6Support.GetPictureHandle6(imgOK.Picture))
-                SigPlus1.LCDWriteBitmap(0, 2, lmOPOS_PINPAD_FORM_APPROVED, 4, 37, 11, VB6Support.GetPictureHandle6(imgClear.Picture))
+                SigPlus1.LCDWriteBitmap(0, 2, 15, 4, 37, 11, VB6Support.GetPictureHandle6(imgClear.Picture))
             End If
         End If
 

@@ -41,7 +41,7 @@ Partial Public Class retCatapult20
                         SigPlus1.LCDCaptureMode = 2
                         SigPlus1.LCDWriteBitmap(0, 2, 0, 20, 240, 44, VB6Support.GetPictureHandle6(imgSign.Picture))
                         SigPlus1.LCDWriteBitmap(0, 2, 207, 4, 21, 11, VB6Support.GetPictureHandle6(imgOK.Picture))
-                        SigPlus1.LCDWriteBitmap(0, 2, lmOPOS_PINPAD_FORM_APPROVED, 4, 37, 11, VB6Support.GetPictureHandle6(imgClear.Picture))
+                        SigPlus1.LCDWriteBitmap(0, 2, 15, 4, 37, 11, VB6Support.GetPictureHandle6(imgClear.Picture))
                         SigPlus1.KeyPadAddHotSpot(0, 1, 197, 5, 19, 17) ' accept
                         SigPlus1.KeyPadAddHotSpot(1, 1, 10, 5, 53, 17) ' clear
                         ' Old ink is cleared before inking is turned on, so a previous signature
@@ -65,7 +65,7 @@ Partial Public Class retCatapult20
                         SigPlus1.LCDCaptureMode = 2
                         SigPlus1.LCDWriteBitmap(0, 2, 0, 20, 240, 44, VB6Support.GetPictureHandle6(imgSign.Picture))
                         SigPlus1.LCDWriteBitmap(0, 2, 207, 4, 21, 11, VB6Support.GetPictureHandle6(imgOK.Picture))
-                        SigPlus1.LCDWriteBitmap(0, 2, lmOPOS_PINPAD_FORM_APPROVED, 4, 37, 11, VB6Support.GetPictureHandle6(imgClear.Picture))
+                        SigPlus1.LCDWriteBitmap(0, 2, 15, 4, 37, 11, VB6Support.GetPictureHandle6(imgClear.Picture))
                         SigPlus1.KeyPadAddHotSpot(0, 1, 197, 5, 19, 17) ' accept
                         SigPlus1.KeyPadAddHotSpot(1, 1, 10, 5, 53, 17) ' clear
                         SigPlus1.ClearTablet()
@@ -237,7 +237,7 @@ Partial Public Class retCatapult20
                         SigPlus1.LCDCaptureMode = 2
                         SigPlus1.LCDWriteBitmap(0, 2, 0, 20, 240, 44, VB6Support.GetPictureHandle6(imgSign.Picture))
                         SigPlus1.LCDWriteBitmap(0, 2, 207, 4, 21, 11, VB6Support.GetPictureHandle6(imgOK.Picture))
-                        SigPlus1.LCDWriteBitmap(0, 2, lmOPOS_PINPAD_FORM_APPROVED, 4, 37, 11, VB6Support.GetPictureHandle6(imgClear.Picture))
+                        SigPlus1.LCDWriteBitmap(0, 2, 15, 4, 37, 11, VB6Support.GetPictureHandle6(imgClear.Picture))
                         SigPlus1.KeyPadAddHotSpot(0, 1, 197, 5, 19, 17) ' accept
                         SigPlus1.KeyPadAddHotSpot(1, 1, 10, 5, 53, 17) ' clear
                         SigPlus1.ClearTablet()
@@ -257,7 +257,7 @@ Partial Public Class retCatapult20
                         SigPlus1.LCDCaptureMode = 2
                         SigPlus1.LCDWriteBitmap(0, 2, 0, 20, 240, 44, VB6Support.GetPictureHandle6(imgSign.Picture))
                         SigPlus1.LCDWriteBitmap(0, 2, 207, 4, 21, 11, VB6Support.GetPictureHandle6(imgOK.Picture))
-                        SigPlus1.LCDWriteBitmap(0, 2, lmOPOS_PINPAD_FORM_APPROVED, 4, 37, 11, VB6Support.GetPictureHandle6(imgClear.Picture))
+                        SigPlus1.LCDWriteBitmap(0, 2, 15, 4, 37, 11, VB6Support.GetPictureHandle6(imgClear.Picture))
                         SigPlus1.KeyPadAddHotSpot(0, 1, 197, 5, 19, 17) ' accept
                         SigPlus1.KeyPadAddHotSpot(1, 1, 10, 5, 53, 17) ' clear
                         SigPlus1.ClearTablet()

@@ -75,7 +75,7 @@ Partial Public Class retCatapult20
                         ' zero-padded "00000" field below never grows past five digits.
                         If VB6Methods.Len6(tmPinPad.sCashBackLimit) > 5 Then tmPinPad.sCashBackLimit = "99999"
                         '                                               f1, command,  cg, ln3, text                  , cg,com,line,activatecommand with default,verifyamount,verifierror,timetowait,processautoentryandcomplete
-                        p_IbmEftSendParm(1, lmIBM_EFT_RETRY_COUNT, 1, 0, "1 0 2 0  13 " & VB6Methods.Format6(VisualBasic6_Support.lib_3libbase_clsBaseCOM_DefInstance.lCOMclng(tmPinPad.sCashBackLimit), "00000") & " 1 1 1 0 301")
+                        p_IbmEftSendParm(1, 300, 1, 0, "1 0 2 0  13 " & VB6Methods.Format6(VisualBasic6_Support.lib_3libbase_clsBaseCOM_DefInstance.lCOMclng(tmPinPad.sCashBackLimit), "00000") & " 1 1 1 0 301")
                     Else
                         If VB6Methods.Len6(tmPinPad.sCashBackLimit) > 5 Then tmPinPad.sCashBackLimit = "99999"
                         ' From level 2 on, the first argument is 0 where level 1 uses 1. Levels 3
@@ -120,7 +120,7 @@ Partial Public Class retCatapult20
                         p_IbmEftSendParm(1, 167, 1, 0, "0") 'DO NOT take cash back - prompt for amount
                     ElseIf lmIbmEftFileSystemLevel = 1 Then 'ieSystemLevel1
                         '                                               f1, command,  cg, ln3, text                  , cg,com,line,activatecommand with default,verifyamount,verifierror,timetowait,processautoentryandcomplete
-                        p_IbmEftSendParm(1, lmIBM_EFT_RETRY_COUNT, 1, 0, "1 0 2 0  13     0 1 1 1 0 301")
+                        p_IbmEftSendParm(1, 300, 1, 0, "1 0 2 0  13     0 1 1 1 0 301")
                     ElseIf lmIbmEftFileSystemLevel = 2 Then 'ieSystemLevel2
                         '                  f1, command,  cg, ln1, text                  , cg, com,line,activatecommand with default,verifyamount,verifierror,timetowait,processautoentryandcomplete
                         p_IbmEftSendParm(1, 11, 1, 0, "1 0 2 0  13     0 1 1 1 0 130")

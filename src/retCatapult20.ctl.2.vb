@@ -332,7 +332,7 @@ eventExit:
 					slPriority = Strings.Right(slPriority, VB6Methods.Len6(slPriority) - 1)
 					' The priority belongs to the most recent T4F entry. Only the low four bits
 					' are kept, so "23" gives 7.
-					lmExtAidPriorities(lmExtAidCount) = VisualBasic6_Support.lib_3libbase_clsBaseCOM_DefInstance.lCOMclng(slPriority) And lmOPOS_PINPAD_FORM_APPROVED
+					lmExtAidPriorities(lmExtAidCount) = VisualBasic6_Support.lib_3libbase_clsBaseCOM_DefInstance.lCOMclng(slPriority) And 15
 					tlStringParse = Nothing
 				End If
 				If lmExtAidCount > 0 Then

@@ -315,7 +315,7 @@ Partial Public Class retCatapult20
                     If lBitIdx > UBound(oBitmap.xPixels) Then Exit Function
                     Select Case (lColIdx - 1) Mod 2
                         Case 0 : lByteIdx = 240
-                        Case 1 : lByteIdx = lmOPOS_PINPAD_FORM_APPROVED
+                        Case 1 : lByteIdx = 15
                     End Select
                     lBitIdx = oBitmap.xPixels(lBitIdx)
                     ' Any mask other than 240 selects the low nibble, and the nibble becomes the
