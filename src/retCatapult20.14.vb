@@ -85,7 +85,7 @@ Partial Public Class retCatapult20
     Private Sub p_FlushPtrSpool()
         Dim bSave As Boolean
         Try
-            If tmRecPtr.lIntType = CType(lib_3enum10.InterfaceType.None_Renamed, lib_3enum10.InterfaceType) Then
+            If tmRecPtr.lIntType = lib_3enum10.InterfaceType.None_Renamed Then
                 Exit Sub
             End If
             bSave = tmRecPtr.bSpoolTouching

@@ -429,7 +429,7 @@ Partial Public Class retCatapult20
             ' back; for example, "12.50" and "5.00" give 17.5 before sCOMcstrFromDbl formats it.
             ' The number is padded to at least four digits, so 7 becomes "0007", and 12345 keeps
             ' all five digits.
-            smAuthMessage = VB6VariantMethods.Chr6(CShort(2)) & _
+            smAuthMessage = VB6VariantMethods.Chr6(2) & _
                             "50.1234567890123456789012345678901234567890" & slTransType & _
                             "0000000010" & _
                             VB6Methods.Format6(lmOposPinPadTransNumber, "0000", 0, 0) & _
@@ -439,7 +439,7 @@ Partial Public Class retCatapult20
                             slDataBatchLine1 & _
                             VB6VariantMethods.Chr6(28) & _
                             VisualBasic6_Support.lib_3libbase_clsBaseCOM_DefInstance.sCOMcstrFromDbl(VisualBasic6_Support.lib_3libbase_clsBaseCOM_DefInstance.dCOMcdbl(smIbmEftAmountDue) + VisualBasic6_Support.lib_3libbase_clsBaseCOM_DefInstance.dCOMcdbl(smOposPinPadCashBack)) & _
-                            VB6VariantMethods.Chr6(28) & VB6VariantMethods.Chr6(CShort(3))
+                            VB6VariantMethods.Chr6(28) & VB6VariantMethods.Chr6(3)
         Catch ex As Exception
             frmError.Warning("retCatapult20.p_OposPinPadBuildAuthMsg", Err.Number, "Oops!")
         End Try

@@ -266,7 +266,7 @@ Done:
             sProgramFileLine = omIbmEftFileLineReader.sFileLineInput()
             ' Each program line gets a fixed prefix and ends with Chr 28, the ASCII field
             ' separator.
-            sProgramData = "02.00000001" & sProgramFileLine & Chr6(CShort(28))
+            sProgramData = "02.00000001" & sProgramFileLine & Chr6(28)
             '
             p_IbmEftSend(sProgramData, True)
             '
@@ -341,7 +341,7 @@ Done:
             ReDim Preserve smIbmEftFindFileNames(lmIbmEftFindFileCount)
             smIbmEftFindFileNames(lmIbmEftFindFileCount) = sFileName
             '
-            p_IbmEftSend("63." & sFileName & Chr6(CShort(28)) & "1", True)
+            p_IbmEftSend("63." & sFileName & Chr6(28) & "1", True)
             '
         Catch ex As Exception
             frmError.Warning("retCatapult20.p_IbmEftFindFile", Err.Number, "Oops!")
