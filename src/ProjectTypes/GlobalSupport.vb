@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-' retCatapult20.36.vb says "Imports VB6 = VisualBasic6_Support". Import targets are looked up
+' retCatapult20.OpenPortsAndOpos.vb says "Imports VB6 = VisualBasic6_Support". Import targets are looked up
 ' from the global namespace, where the project's module (RalmeVia.VisualBasic6_Support) is not,
 ' so this class gives the alias the one member that file uses. Code inside RalmeVia still finds
 ' the module first.

@@ -5,7 +5,7 @@ Option Explicit On
 ' with literals or with the private lm*/im* constants of retCatapult20 take those values.
 
 ''' <summary>
-''' Error codes raised through the DoError event. retCatapult20.30.vb imports the members
+''' Error codes raised through the DoError event. retCatapult20.SendData.vb imports the members
 ''' (Imports RalmeVia.eretErrCode), so the enum must stay in the root namespace. The codes lie
 ''' above the VB run-time error numbers because Err.Number is stored in the same type.
 ''' </summary>

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 ''' <summary>
-''' Home of the enumerations that retCatapult20.38.vb reaches as VB6.Enums.X. A type or
+''' Home of the enumerations that retCatapult20.SignaturePrintAndCustomerDisplay.vb reaches as VB6.Enums.X. A type or
 ''' namespace called VB6 would clash with the files that alias VB6 to the VB6 support library,
 ''' so the project maps the alias instead: &lt;Import Include="VB6 = RalmeVia.VB6Compat" /&gt;
 ''' (a file's own VB6 alias overrides the project one).

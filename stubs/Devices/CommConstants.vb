@@ -1,7 +1,7 @@
 ' Stand-ins for the constants of the serial communication controls that src/ names: the MSComm
 ' control's type library (MSCommLib: HandshakeConstants and the CommEvent values comEv*) and the
 ' PDQComm control's (PdqcommLib: enumHandType, transfer dialog and protocol constants).
-' retCatapult20.39.vb reads the comEv* values unqualified while importing only CATEnumLib, so they
+' retCatapult20.DeviceEventHandlers.vb reads the comEv* values unqualified while importing only CATEnumLib, so they
 ' are given there.
 Option Strict Off
 Option Explicit On

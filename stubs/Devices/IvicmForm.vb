@@ -7,7 +7,7 @@ Option Explicit On
 Imports DeviceStandIns
 
 Namespace ocxw_ivicmform
-    ' Constant groups of the driver that retCatapult20.26.vb imports; none of their members is used.
+    ' Constant groups of the driver that retCatapult20.PinPadInitStrings.vb imports; none of their members is used.
     Public NotInheritable Class sc_PrinterAlignment
         Private Sub New()
         End Sub

@@ -13,7 +13,7 @@ Imports DeviceStandIns
 Imports PdqcommLib
 
 Namespace ocxw_pdqcom32
-    ' Response constants of the control that retCatapult20.34.vb imports; none of them is used.
+    ' Response constants of the control that retCatapult20.W40TranslateAndXmit.vb imports; none of them is used.
     Public NotInheritable Class PdqResponses
         Private Sub New()
         End Sub
