@@ -287,7 +287,7 @@ Partial Public Class retCatapult20 ' 3RET20 - Hardware communication methods
 
                 lRecMonConnectStart = GetTickCount()
                 ' Waits at most 250 ms for the state to leave connecting. After that the monitor
-                ' is treated as unreachable for this attempt.
+                ' is treated as unreachable for this attempt, and the pending socket is closed.
                 Do While smTcpRecMonState = smTCP_STATE_CONNECTING
                     If GetTickCount() > lRecMonConnectStart + 250 Then
                         smTcpRecMonState = smTCP_STATE_DISCONNECTED
