@@ -262,6 +262,8 @@ Partial Public Class retCatapult20
 	                    Unload6(frmScale)
 	                End If
 	                If tmPinPad.lIntType = 10 Then
+	                    ' The poll timer would otherwise go on writing to the unloaded pad.
+	                    tmrIbmEftPoll.Enabled = False
 	                    Unload6(frmVirtPP)
 	                End If
 	                If tmBarcode(1).lIntType = 10 Or tmBarcode(2).lIntType = 10 Or

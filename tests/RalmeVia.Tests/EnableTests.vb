@@ -13,12 +13,15 @@ Public Class EnableTests
             For Each name In Screens
                 Assert.True(Ui.OpenForm(name) IsNot Nothing, name & " is not open")
             Next
+            Host.Call_(f, "Enabled False")
+            For Each name In Screens
+                Assert.True(Ui.OpenForm(name) Is Nothing, name & " is still open")
+            Next
+            ' Nothing polls the unloaded pad afterwards.
+            Assert.False(Ui.WaitFor(Function() Ui.OpenForm("frmError") IsNot Nothing, 500), "frmError is open")
         Finally
             Host.Stop(f)
         End Try
-        For Each name In Screens
-            Assert.True(Ui.OpenForm(name) Is Nothing, name & " is still open")
-        Next
     End Sub
 
     ' On the 1280x1024 screen of xvfb-run: the pad's Authorization and the panel's Scan lie inside their windows
