@@ -363,7 +363,7 @@ L1:
                 x = 1
                 While (x <= oBitmap.oBMIH.lBiWidth)
                     i = oBitmap.oBMIH.lBiWidth - x + 1
-                    If (i > (x + 126)) Then i = 127
+                    If (i > 127) Then i = 127
                     s = s & Chr6(27) & "X" & Chr6(i Mod 256) & Chr6(i \ 256) ' n1 n2
                     ' copy the bit image data that now fits
                     i = x + i - 1
