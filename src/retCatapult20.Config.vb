@@ -81,6 +81,7 @@ Partial Public Class retCatapult20
                 p_GetSigCaptureConfig(VisualBasic6_Support.lib_3enum10_clsRETINIconst_DefInstance.sgRETINI_DEV_SIGNATURE2)
             End If
         Catch ex As Exception
+            frmError.Warning("retCatapult20.p_GetConfig", Err.Number, "Oops!")
         End Try
     End Sub
 

@@ -220,6 +220,23 @@ Public Class DrawerSoundStatusTests
     End Sub
 
     <Fact>
+    Public Sub ADeviceSectionThatCannotBeReadIsReported()
+        ' A COM scale without a port setting: its port number can't be read.
+        Dim f = PostStart("Devices:Scale|Interface=COM")
+        Try
+            Assert.True(Ui.WaitFor(Function() Ui.OpenForm("frmError") IsNot Nothing), "no error dialog")
+            Dim er = Ui.OpenForm("frmError")
+            Assert.Contains("Routine = retCatapult20.p_GetConfig", ErrorText(er))
+            Ui.Run(Sub() CObj(er.Controls.Find("cmdContinue", True).First()).PerformClick())
+            Assert.True(Ui.WaitFor(Function() Application.OpenForms("frmVirtual") IsNot Nothing), "Enabled did not finish")
+        Finally
+            If Ui.OpenForm("frmError") IsNot Nothing Then Ui.Run(Sub() CObj(Ui.OpenForm("frmError").Controls.Find("cmdContinue", True).First()).PerformClick())
+            Ui.WaitFor(Function() f() IsNot Nothing)
+            Host.Stop(f())
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TheWarningAlsoClosesWithTheContinueKey()
         Dim f = PostStart("Devices:Barcode1|Interface=COM", "Devices:Barcode1|z.com.port|s.com.port=COM40")
         Try
