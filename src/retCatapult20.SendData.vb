@@ -59,12 +59,14 @@ Partial Public Class retCatapult20
                 VisualBasic6_Support.lib_3enum10_clsNativeMethodsWinspool_DefInstance.EndDocPrinter(hPrinter)
                 VisualBasic6_Support.lib_3enum10_clsNativeMethodsWinspool_DefInstance.ClosePrinter(hPrinter)
                 frmError.Warning(FSMod, lFunctionReturnValue, "EndPagePrinter failed.")
+                Exit Sub
             End If
             lFunctionReturnValue = VisualBasic6_Support.lib_3enum10_clsNativeMethodsWinspool_DefInstance.EndDocPrinter(hPrinter)
             If Not CBool(lFunctionReturnValue) Then
                 lFunctionReturnValue = VisualBasic6_Support.lib_3enum10_clsNativeMethodsKernel32_DefInstance.GetLastError()
                 VisualBasic6_Support.lib_3enum10_clsNativeMethodsWinspool_DefInstance.ClosePrinter(hPrinter)
                 frmError.Warning(FSMod, lFunctionReturnValue, "EndDocPrinter failed.")
+                Exit Sub
             End If
             lFunctionReturnValue = VisualBasic6_Support.lib_3enum10_clsNativeMethodsWinspool_DefInstance.ClosePrinter(hPrinter)
             If Not CBool(lFunctionReturnValue) Then
@@ -321,6 +323,7 @@ L1:
                                 Next
                                 sQueData = .sFullString
                             End With
+                            VisualBasic6_Support.lib_3libbase_clsBaseCOM_DefInstance.COMstringGSub(vbCr, vbCrLf, sQueData)
                             lFunctionReturnValue = OPOSPrinter.PrintNormal(tmRecPtr.lOposDest, sQueData)
                         Else
                             lFunctionReturnValue = OPOSPrinter.PrintNormal(tmRecPtr.lOposDest, sQueData)

@@ -79,6 +79,54 @@ Public Class OutputDeviceTests
     End Sub
 
     <Fact>
+    Public Sub StarLogoWiderThan127DotsGoesOutInBlocksOf127Columns()
+        Dim port = TempPort()
+        Dim f = Host.Start("Devices:RecPtr|Interface=LPT", "Devices:RecPtr|z.lpt.port|s.lpt.port=" & port, "Devices:RecPtr|s.control.language=StarSCP700",
+                           "Devices:RecPtr|s.graphic.names=Logo", "Devices:RecPtr|Logo|Enabled=True")
+        Try
+            ' A white bitmap of 300 x 24 pixels, 24 bits a pixel: file header, 40-byte info header, rows of 900 bytes.
+            Dim bmp As New List(Of Byte)(Text.Encoding.ASCII.GetBytes("BM"))
+            For Each v In {54 + 900 * 24, 0, 54, 40, 300, 24, &H180001}
+                bmp.AddRange(BitConverter.GetBytes(v))
+            Next
+            bmp.AddRange(New Byte(23) {})
+            bmp.AddRange(Enumerable.Repeat(CByte(255), 900 * 24))
+            Dim logos = Directory.CreateDirectory(Path.Combine(Path.GetDirectoryName(lib_3libbase.clsBaseINI.sINIsysFileName), "Logos"))
+            File.WriteAllBytes(Path.Combine(logos.FullName, "Logo.bmp"), bmp.ToArray())
+            Host.Call_(f, "W40Print 0TAG=LOGO,Logo")
+            Assert.True(Ui.WaitFor(Function() File.Exists(port) AndAlso FileText(port).EndsWith(ChrW(27) & "J" & ChrW(12))), "no logo printed")
+            ' Each ESC X n1 n2 block holds n1 + n2 * 256 columns.
+            Dim printed = FileText(port)
+            Dim blocks As New List(Of Integer)
+            Dim at = printed.IndexOf(ChrW(27) & "X")
+            While at >= 0
+                blocks.Add(AscW(printed(at + 2)) + 256 * AscW(printed(at + 3)))
+                at = printed.IndexOf(ChrW(27) & "X", at + 4)
+            End While
+            Assert.Equal({127, 127, 46}, blocks)
+        Finally
+            Host.Stop(f)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub OposReceiptWithALineWidthKeepsTheLineFeeds()
+        Dim printed As New StringWriter()
+        Dim listener As New TextWriterTraceListener(printed)
+        Trace.Listeners.Add(listener)
+        Dim f = Host.Start("Devices:RecPtr|Interface=OPOS", "Devices:RecPtr|z.opos|s.device.name=Printer", "Devices:RecPtr|z.opos|l.rec.line.chars=42")
+        Try
+            Host.Call_(f, "W40Print ""A\x0D\x0AB""")
+            listener.Flush()
+            ' The stand-in printer writes each output to the trace; 42 characters a line centre 40 with one blank.
+            Assert.Contains("OPOS printer station 2:  A" & vbCrLf & " B", printed.ToString())
+        Finally
+            Trace.Listeners.Remove(listener)
+            Host.Stop(f)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ReceiptMonitorGetsEveryLineMasked()
         Dim listener As New TcpListener(IPAddress.Loopback, 0)
         listener.Start()
