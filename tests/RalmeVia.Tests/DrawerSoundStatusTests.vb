@@ -29,6 +29,13 @@ Public Class DrawerSoundStatusTests
         Return Function() f
     End Function
 
+    ' Continues a dialog still open, then stops the host that PostStart started.
+    Private Shared Sub StopPosted(ByVal f As Func(Of HostForm))
+        If Ui.OpenForm("frmError") IsNot Nothing Then Ui.Run(Sub() CObj(Ui.OpenForm("frmError").Controls.Find("cmdContinue", True).First()).PerformClick())
+        Ui.WaitFor(Function() f() IsNot Nothing)
+        Host.Stop(f())
+    End Sub
+
     ' Everything frmError shows, as "name=text" lines.
     Private Shared Function ErrorText(ByVal er As Form) As String
         Return Ui.Run(Function() String.Join(vbLf, er.Controls.Cast(Of Control)().Where(Function(c) c.Visible).Select(Function(c) c.Name & "=" & c.Text)))
@@ -213,9 +220,7 @@ Public Class DrawerSoundStatusTests
             Assert.Equal("= True", Host.Call_(f(), "Enabled"))
             Assert.Empty(Host.Raised(f(), "DoError"))
         Finally
-            If Ui.OpenForm("frmError") IsNot Nothing Then Ui.Run(Sub() CObj(Ui.OpenForm("frmError").Controls.Find("cmdContinue", True).First()).PerformClick())
-            Ui.WaitFor(Function() f() IsNot Nothing)
-            Host.Stop(f())
+            StopPosted(f)
         End Try
     End Sub
 
@@ -230,9 +235,7 @@ Public Class DrawerSoundStatusTests
             Ui.Run(Sub() CObj(er.Controls.Find("cmdContinue", True).First()).PerformClick())
             Assert.True(Ui.WaitFor(Function() Application.OpenForms("frmVirtual") IsNot Nothing), "Enabled did not finish")
         Finally
-            If Ui.OpenForm("frmError") IsNot Nothing Then Ui.Run(Sub() CObj(Ui.OpenForm("frmError").Controls.Find("cmdContinue", True).First()).PerformClick())
-            Ui.WaitFor(Function() f() IsNot Nothing)
-            Host.Stop(f())
+            StopPosted(f)
         End Try
     End Sub
 
@@ -255,9 +258,7 @@ Public Class DrawerSoundStatusTests
             Assert.True(Ui.WaitFor(Function() Ui.OpenForm("frmError") Is Nothing), "the C key did not close the dialog")
             Assert.True(Ui.WaitFor(Function() Application.OpenForms("frmVirtual") IsNot Nothing), "Enabled did not finish")
         Finally
-            If Ui.OpenForm("frmError") IsNot Nothing Then Ui.Run(Sub() CObj(Ui.OpenForm("frmError").Controls.Find("cmdContinue", True).First()).PerformClick())
-            Ui.WaitFor(Function() f() IsNot Nothing)
-            Host.Stop(f())
+            StopPosted(f)
         End Try
     End Sub
 End Class
